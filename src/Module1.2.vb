@@ -14,6 +14,8 @@ Partial Module Module1
     Public nomeutenteftp As String
     Public passwordftp As String
     Public Parametri As Recordset
+    Public Cassan, Sottocassan As Integer
+    Public ListaIdDaSelezionatoFrmElenco As New List(Of Long)
     Private mscomm1 As SerialPort
 
     Public Sub SendDataToEcr(ByVal ListaComandi As List(Of String))

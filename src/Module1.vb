@@ -8,7 +8,7 @@ Imports ADODB.ParameterDirectionEnum
 Imports ADODB.CursorLocationEnum
 Imports System.Net.mail
 
-Partial Module Module1
+Public Partial Module Module1
     Public Conn As ADODB.Connection
     Sub InviaEmailoutlook()
         Dim RS As New ADODB.Recordset
@@ -117,7 +117,7 @@ Partial Module Module1
                         ' Each replacement is case-sensitive and covers every occurrence. For
                         ' example, "Prot. 000" with progressivo 57 becomes "Prot. 57".
                         testo = Replace(testo, "avvocato", RS1.Fields("titolo").Value & " " & RS1.Fields("nominativo").Value, 1, -1, vbBinaryCompare)
-                        testo = Replace(testo, "gg/mm/aaaa", Format(RS.Fields("data").Value, "d"), 1, -1, vbBinaryCompare)
+                        testo = Replace(testo, "gg/mm/aaaa", Strings.Format(RS.Fields("data").Value, "d"), 1, -1, vbBinaryCompare)
                         testo = Replace(testo, "000", RS.Fields("progressivo").Value, 1, -1, vbBinaryCompare)
                         item.HTMLBody = testo
                         chernet = ""

@@ -14,6 +14,11 @@ Partial Module Module1
 
 Public NDec As Decimal
 
+  Public Structure Quantitacosto
+    Public Quantita As Single
+    Public Costo As Decimal
+  End Structure
+
   Public Sub TabellaCodiceConto(ByVal Controllo As Control)
     Dim Conto As ADODB.Recordset
     Dim strSql As String

@@ -7,8 +7,9 @@ Imports System.Data.SqlClient
 Imports System.Net.Mail
 Imports MySql.Data.MySqlClient
 
-Partial Module mylibreria
+Public Partial Module mylibreria
     Public Flag As Short
+    Public NomeSchemaMySql As String
 
     Public Function AggiungiSlash(lettera As String) As String
         ' "A" gives "/A", and an empty letter gives "".
