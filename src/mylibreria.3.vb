@@ -249,8 +249,8 @@ Partial Module mylibreria
             Dim caratt2 As String = ""
             Dim fAggiungi As Boolean = True
             If nomecampo = "NOTE" Or nomecampo = "PASSWORD" Then
-                caratt = "["
-                caratt2 = "]"
+                caratt = "`"
+                caratt2 = "`"
             End If
 
             If Not mycampo.Properties("IsAutoIncrement").Value Then
@@ -419,13 +419,13 @@ Partial Module mylibreria
         If myconn.State = ADODB.ObjectStateEnum.adStateClosed Then myconn = Conn
 
         If IsNothing(myconn) OrElse myconn.State = ADODB.ObjectStateEnum.adStateClosed Then
-            Rst.Open("Select  top 1  * from " & mytabella & " " & "", Conn, 3, 3)
+            Rst.Open("Select * from " & mytabella & " limit 1", Conn, 3, 3)
             For Each mycampo As ADODB.Field In Rst.Fields
                 If mycampo.Name.ToUpper = Campo.ToUpper Then Return True
             Next
             Return False
         Else
-            Rst.Open("Select  top 1  * from " & mytabella & " " & "", myconn, 3, 3)
+            Rst.Open("Select * from " & mytabella & " limit 1", myconn, 3, 3)
             For Each mycampo As ADODB.Field In Rst.Fields
                 If mycampo.Name.ToUpper = Campo.ToUpper Then Return True
             Next

@@ -9,7 +9,7 @@ Partial Module mylibreria
         Dim ctrls As New ControlsCollection(myform)
         Dim obj As Control
         Dim recordDestinazione As New ADODB.Recordset
-        recordDestinazione.Open("Select  top 1  * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc " & "", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        recordDestinazione.Open("Select * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc limit 1", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If recordDestinazione.BOF = False Then
             For Each fld As ADODB.Field In recordDestinazione.Fields
                 Mycampo = UCase(fld.Name)
@@ -82,7 +82,7 @@ Partial Module mylibreria
         Dim CampiAggiornare As String = ""
         Dim comando As New ADODB.Command
 
-        recordDestinazione.Open("Select  top 1  * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc " & "", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        recordDestinazione.Open("Select * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc limit 1", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If recordDestinazione.BOF Then
             Chiave = RecordVuotoMysql(Mytabella, MyConn, NomeCampoChiave, Chiave)
         End If
@@ -95,8 +95,8 @@ Partial Module mylibreria
                 Dim Achiudo As String = ""
                 Dim Valido As Boolean = True
                 If Mycampo = "NOTE" Or Mycampo = "PASSWORD" Then
-                    Aperento = "["
-                    Achiudo = "]"
+                    Aperento = "`"
+                    Achiudo = "`"
                 End If
                 If Not fld.Properties("IsAutoIncrement").Value And ctrls.Controls.Contains(Mycampo) Then
                     SCampo = ctrls.Controls(Mycampo)
@@ -192,7 +192,7 @@ Partial Module mylibreria
         Dim recordDestinazione As New ADODB.Recordset
         Dim recordSorgente As New ADODB.Recordset
         Dim Campi As String = ""
-        recordDestinazione.Open("Select  top 1  * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc " & "", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        recordDestinazione.Open("Select * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc limit 1", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         With recordDestinazione
             If recordDestinazione.BOF Then
                 recordDestinazione.AddNew()
