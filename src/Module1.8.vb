@@ -235,6 +235,28 @@ Partial Module Module1
         Return True
     End Function
     ''' <summary>
+    ''' The assignments of one sheet row for "update magazz set": ",campo=value" for each column whose
+    ''' upper-cased header is a field of magazz, text quoted through Rp, numbers through RValuta.
+    ''' </summary>
+    Private Function CreaQueryPerImportArticoli(ByVal xlWSht As Microsoft.Office.Interop.Excel.Worksheet, ByVal NumeroRecord As Integer, ByVal colonne As List(Of String)) As String
+        Dim Rs As New ADODB.Recordset
+        Dim q As String = ""
+        Rs.Open("select * from magazz limit 1", Conn, 3, 3)
+        For i As Integer = 1 To colonne.Count
+            If colonne(i - 1) <> "" AndAlso EsisteCampo(Rs.Fields, colonne(i - 1)) Then
+                Dim valore As Object = xlWSht.Cells(NumeroRecord, i).value
+                Select Case Rs.Fields(colonne(i - 1)).Type
+                    Case 2 To 6, 11, 16, 20, 131
+                        q &= "," & colonne(i - 1) & "=" & RValuta(CdblX(valore))
+                    Case Else
+                        q &= "," & colonne(i - 1) & "='" & Rp(NullotoVuoto(valore)) & "'"
+                End Select
+            End If
+        Next
+        Rs.Close()
+        Return q
+    End Function
+    ''' <summary>
     ''' Returns myport when the system lists it, otherwise the first listed port, or "" when no port
     ''' exists.
     ''' </summary>
