@@ -1,0 +1,23 @@
+#!/usr/bin/env bash
+# Installs what the library needs on Debian when missing (Mono, Xvfb, MariaDB), starts MariaDB on
+# 127.0.0.1:3306 and loads src/schema.sql into a fresh database "ralmero" (user ralmero/ralmero).
+set -euo pipefail
+cd "$(dirname "$0")/.."
+need=()
+command -v mono >/dev/null || need+=(mono-complete)
+command -v xvfb-run >/dev/null || need+=(xvfb xauth)
+command -v mariadbd >/dev/null || need+=(mariadb-server)
+if [ ${#need[@]} -gt 0 ]; then
+  apt-get update -qq
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
+fi
+if ! mariadb-admin ping >/dev/null 2>&1; then
+  mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
+  (mariadbd-safe --bind-address=127.0.0.1 --port=3306 >/dev/null 2>&1 &)
+  for _ in $(seq 1 60); do mariadb-admin ping >/dev/null 2>&1 && break; sleep 1; done
+fi
+mariadb -e "drop database if exists ralmero; create database ralmero character set utf8mb4;
+  create user if not exists 'ralmero'@'127.0.0.1' identified by 'ralmero';
+  create user if not exists 'ralmero'@'localhost' identified by 'ralmero';
+  grant all on ralmero.* to 'ralmero'@'127.0.0.1'; grant all on ralmero.* to 'ralmero'@'localhost';"
+mariadb ralmero < src/schema.sql
