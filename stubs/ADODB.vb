@@ -449,27 +449,25 @@ Namespace ADODB
     End Class
 
     ''' <summary>
-    ''' One column of the row that was current when the field was taken. As under ADO, a field used as
+    ''' One column of the row that was current when the field was taken, which it keeps after a move or Close. As under ADO, a field used as
     ''' a value stands for its Value: in conversions, operators, Format and a grid cell's text.
     ''' </summary>
     Public Class Field
         Implements IConvertible, IFormattable
 
-        Private ReadOnly Origine As Recordset
-        Private ReadOnly Riga As Integer
+        Private ReadOnly Colonna As Colonna
+        Private ReadOnly Riga As Object()
+        Private ReadOnly Modificate As HashSet(Of Integer)
         Private ReadOnly Indice As Integer
 
         Friend Sub New(origine As Recordset, riga As Integer, indice As Integer)
-            Me.Origine = origine
-            Me.Riga = riga
+            Colonna = origine.Colonne(indice)
+            If riga >= 0 AndAlso riga < origine.Righe.Count Then
+                Me.Riga = origine.Righe(riga)
+                Modificate = origine.Modificate(riga)
+            End If
             Me.Indice = indice
         End Sub
-
-        Private ReadOnly Property Colonna As Colonna
-            Get
-                Return Origine.Colonne(Indice)
-            End Get
-        End Property
 
         Public ReadOnly Property Name As String
             Get
@@ -497,11 +495,11 @@ Namespace ADODB
 
         Public Property Value As Object
             Get
-                If Riga < 0 OrElse Riga >= Origine.Righe.Count Then Throw New InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.")
-                Return Origine.Righe(Riga)(Indice)
+                If Riga Is Nothing Then Throw New InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.")
+                Return Riga(Indice)
             End Get
             Set(v As Object)
-                If Riga < 0 OrElse Riga >= Origine.Righe.Count Then Throw New InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.")
+                If Riga Is Nothing Then Throw New InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.")
                 If v Is Nothing OrElse TypeOf v Is DBNull Then
                     v = DBNull.Value
                 ElseIf TypeOf v Is Field Then
@@ -514,8 +512,8 @@ Namespace ADODB
                         v = Convert.ChangeType(v, Colonna.TipoNet, CultureInfo.CurrentCulture)
                     End If
                 End If
-                Origine.Righe(Riga)(Indice) = v
-                Origine.Modificate(Riga).Add(Indice)
+                Riga(Indice) = v
+                Modificate.Add(Indice)
             End Set
         End Property
 
