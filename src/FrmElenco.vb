@@ -184,7 +184,7 @@ Public Class FrmElenco
 
         If IsNothing(griglia.CurrentRow) Then Exit Sub
         If Flag = "IdNumberFattura" Then
-            VisualizzaDettaglioFattura(CLng(CdblX(griglia.CurrentRow.Cells("idnumberfattura").Value)))
+            VisualizzaDettaglioFattura(CLng(CdblX(griglia.CurrentRow.Cells("IdNumberFattura").Value)))
         End If
         If Flag = "3211" Then
             ActControl.Text = CdblX(griglia.CurrentRow.Cells("id").Value)
@@ -294,14 +294,14 @@ Public Class FrmElenco
                     frmDettaglio.griglia.Rows.Add()
                     frmDettaglio.griglia("idnum", intRow).Value = .Fields("idnum").Value
                     frmDettaglio.griglia("codice", intRow).Value = .Fields("codice").Value
-                    frmDettaglio.griglia("descrizione", intRow).Value = .Fields("Descrizione").Value
-                    frmDettaglio.griglia("um", intRow).Value = .Fields("UM").Value
+                    frmDettaglio.griglia("Descrizione", intRow).Value = .Fields("Descrizione").Value
+                    frmDettaglio.griglia("UM", intRow).Value = .Fields("UM").Value
                     frmDettaglio.griglia("Quantità", intRow).Value = .Fields("Quantità").Value
 
                     frmDettaglio.griglia("prezzo_unitario", intRow).Value = Format(.Fields("prezzo_unitario").Value, SFormato)
 
-                    frmDettaglio.griglia("sconto1", intRow).Value = zerotoVuoto(.Fields("Sconto1").Value)
-                    frmDettaglio.griglia("sconto2", intRow).Value = zerotoVuoto(.Fields("Sconto2").Value)
+                    frmDettaglio.griglia("Sconto1", intRow).Value = zerotoVuoto(.Fields("Sconto1").Value)
+                    frmDettaglio.griglia("Sconto2", intRow).Value = zerotoVuoto(.Fields("Sconto2").Value)
                     ' The line total is unit price times quantity with no discount applied. For
                     ' example, 2.50 × 4 shows 10 in SFormato.
                     frmDettaglio.griglia("Prezzo tot.", intRow).Value = Format(.Fields("prezzo_unitario").Value * .Fields("Quantità").Value, SFormato)
@@ -542,7 +542,7 @@ Public Class FrmElenco
 
     End Sub
 
-    Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click
+    Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click, ToolStripButton6.Click
         ' The table has one column per grid column, hidden ones included, so the PDF shows columns
         ' the grid hides.
         Dim pdfTable As New iTextSharp.text.pdf.PdfPTable(griglia.ColumnCount)

@@ -434,9 +434,9 @@ Partial Module Module1
 
         'resettare la griglia
         griglia.Columns.Clear()
-        griglia.Columns.Add("NRata", "N. rata")
-        griglia.Columns.Add("Scadenza", "Scadenza")
-        griglia.Columns.Add("Importo", "Importo")
+        griglia.Columns.Add("nrata", "N. rata")
+        griglia.Columns.Add("scadenza", "Scadenza")
+        griglia.Columns.Add("importo", "Importo")
         ' The grid is cleared before the lookup, so an unknown codpag leaves the three columns
         ' with no rows.
         rs.Open("select * from Pagamento  where codice=" & codpag, Conn, 3, 3)

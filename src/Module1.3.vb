@@ -342,17 +342,16 @@ Partial Module Module1
         FF.Text = "Elenco voci"
         FF.Lista.ColumnCount = 0
         FF.Lista.RowCount = 0
-        FF.Lista.Columns.Add("Codice", "Codice")
-        FF.Lista.Columns.Add("Descrizione", "Descrizione")
-        FF.Lista.Columns.Add("Fornitore", "Fornitore")
-        ' Column lookup by name ignores case, so "codice" finds the column added as "Codice".
+        FF.Lista.Columns.Add("codice", "Codice")
+        FF.Lista.Columns.Add("descrizione", "Descrizione")
+        FF.Lista.Columns.Add("fornitore", "Fornitore")
         FF.Lista.Columns("codice").HeaderText = "Codice"
         FF.Lista.Columns("descrizione").HeaderText = "Descrizione"
         FF.Lista.Columns("fornitore").HeaderText = "Fornitore"
         FF.Lista.Columns("codice").Width = 100
         FF.Lista.Columns("descrizione").Width = FrmListaGen.Lista.Width
-        FF.Lista.Columns("Codice").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-        FF.Lista.Columns("Descrizione").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+        FF.Lista.Columns("codice").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+        FF.Lista.Columns("descrizione").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
         Dim mynR As Int16
         mynR = -1
 

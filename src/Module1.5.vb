@@ -38,20 +38,20 @@ Partial Module Module1
             .ColumnCount = 0
             .Columns.Add("id", "id")
             .Columns.Add("IdNumberFattura", "IdNumberFattura")
-            .Columns.Add("Data", "Data")
-            .Columns.Add("Tipodocumento", "Tipo documento")
-            .Columns.Add("Data doc.", "Data doc.")
+            .Columns.Add("data", "Data")
+            .Columns.Add("tipodocumento", "Tipo documento")
+            .Columns.Add("data doc.", "Data doc.")
             .Columns.Add("Num. doc.", "Num. doc.")
-            .Columns.Add("Quantità", "Quantità")
-            .Columns.Add("Quantità2", "Quantità 2°")
-            .Columns.Add("Prezzo", "Prezzo")
-            .Columns.Add("Costo", "Costo")
-            .Columns.Add("Cliente", "Cliente")
-            .Columns.Add("Note", "Note")
-            .Columns.Add("Numero seriale", "Numero seriale")
-            .Columns.Add("Lotto", "Lotto")
-            .Columns.Add("Operatore", "Operatore")
-            .Columns.Add("Magazzino", "Magazzino")
+            .Columns.Add("quantità", "Quantità")
+            .Columns.Add("quantità2", "Quantità 2°")
+            .Columns.Add("prezzo", "Prezzo")
+            .Columns.Add("costo", "Costo")
+            .Columns.Add("cliente", "Cliente")
+            .Columns.Add("note", "Note")
+            .Columns.Add("numero seriale", "Numero seriale")
+            .Columns.Add("lotto", "Lotto")
+            .Columns.Add("operatore", "Operatore")
+            .Columns.Add("magazzino", "Magazzino")
 
 
             .Columns("id").Visible = False
@@ -158,13 +158,13 @@ Partial Module Module1
 
                 FRisultati.griglia.Item("idnum", iriga).Value = !idnum
                 FRisultati.griglia.Item("codice", iriga).Value = !codice
-                FRisultati.griglia.Item("descrizione", iriga).Value = !Descrizione
-                FRisultati.griglia.Item("um", iriga).Value = !UM
+                FRisultati.griglia.Item("Descrizione", iriga).Value = !Descrizione
+                FRisultati.griglia.Item("UM", iriga).Value = !UM
                 FRisultati.griglia.Item("Quantità", iriga).Value = !Quantità
                 FRisultati.griglia.Item("Quantità2", iriga).Value = !Quantità2
                 FRisultati.griglia.Item("prezzo_unitario", iriga).Value = Format(!prezzo_unitario, SFormatop)
-                FRisultati.griglia.Item("sconto1", iriga).Value = zerotoVuoto(!sconto1)
-                FRisultati.griglia.Item("sconto2", iriga).Value = zerotoVuoto(!sconto2)
+                FRisultati.griglia.Item("Sconto1", iriga).Value = zerotoVuoto(!sconto1)
+                FRisultati.griglia.Item("Sconto2", iriga).Value = zerotoVuoto(!sconto2)
                 myqta = Nulloto0(!Quantità)
                 If Nulloto0(![Quantità2]) <> 0 Then
                     myqta = Nulloto0(!Quantità2)

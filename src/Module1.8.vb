@@ -207,7 +207,7 @@ Partial Module Module1
             FrmElenco.Flag = "anagraficaarticolo"
             FrmElenco.griglia.Rows.Clear()
             FrmElenco.griglia.ColumnCount = 0
-            FrmElenco.griglia.Columns.Add("Id", "Id")
+            FrmElenco.griglia.Columns.Add("id", "Id")
             FrmElenco.griglia.Columns.Add("Codice", "Codice")
             FrmElenco.griglia.Columns.Add("Descrizione", "Descrizione")
             FrmElenco.griglia.Columns.Add("Costo prima", "Costo prima")
