@@ -89,7 +89,7 @@ Public Class frmEditTabella
         c = t_rs.Fields(griglia.Columns(e.ColumnIndex).HeaderText)
         If c.Type = 133 Or c.Type = 135 Then
             If IsDate(griglia.CurrentCell.Value) Then
-                MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "='" & str_to_date(griglia.CurrentCell.Value) & "' where id=" & idrecord)
+                MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "=" & str_to_date(griglia.CurrentCell.Value) & " where id=" & idrecord)
             Else
                 MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "=null where id=" & idrecord)
             End If
