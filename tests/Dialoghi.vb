@@ -25,7 +25,9 @@ Public Class Dialoghi
                 Dim ultimo As Form = aperti.Last()
                 If Not ultimo.GetType().Name.Contains(coda.Peek().Chiave) Then Return
                 fatti.Add(ultimo)
-                coda.Dequeue().Azione(ultimo)
+                ' Run after the tick, so that a dialog the step opens gets its own turn.
+                Dim azione As Action(Of Form) = coda.Dequeue().Azione
+                ultimo.BeginInvoke(Sub() azione(ultimo))
             End Sub
         timer.Start()
     End Sub
