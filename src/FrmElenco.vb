@@ -496,7 +496,7 @@ Public Class FrmElenco
         griglia.ClipboardCopyMode = DataGridViewClipboardCopyMode.EnableWithoutHeaderText
         griglia.SelectAll()
 
-        If (griglia.GetCellCount(DataGridViewElementStates.Selected) > 0) Then
+        If (griglia.SelectedCells.Count > 0) Then
             ' When the clipboard is held by another program an ExternalException is raised, and
             ' the copy is skipped without notice.
             Try
