@@ -1,12 +1,14 @@
 #!/usr/bin/env bash
-# Installs what the library needs on Debian when missing (Mono, Xvfb, MariaDB), starts MariaDB on
-# 127.0.0.1:3306 and loads src/schema.sql into a fresh database "ralmero" (user ralmero/ralmero).
+# Installs what the library needs on Debian when missing (Mono, Xvfb, MariaDB, CUPS with a PDF queue),
+# starts MariaDB on 127.0.0.1:3306 and loads src/schema.sql into a fresh database "ralmero"
+# (user ralmero/ralmero), and starts CUPS with the default queue "PDF" (cups-pdf).
 set -euo pipefail
 cd "$(dirname "$0")/.."
 need=()
 command -v mono >/dev/null || need+=(mono-complete)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server)
+command -v cupsd >/dev/null || need+=(cups cups-pdf)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
@@ -26,3 +28,9 @@ mariadb -e "drop database if exists ralmero; create database ralmero character s
   create user if not exists 'ralmero'@'localhost' identified by 'ralmero';
   grant all on ralmero.* to 'ralmero'@'127.0.0.1'; grant all on ralmero.* to 'ralmero'@'localhost';"
 mariadb ralmero < src/schema.sql
+pgrep -x cupsd >/dev/null || cupsd
+for _ in $(seq 1 30); do lpstat -r >/dev/null 2>&1 && break; sleep 1; done
+if ! lpstat -p PDF >/dev/null 2>&1; then
+  lpadmin -p PDF -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+fi
+lpadmin -d PDF
