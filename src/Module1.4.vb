@@ -291,17 +291,17 @@ Partial Module Module1
 
 
         ' The default is 1, then the last tipomov=2 quantity. A positive gap to Scortamassima wins
-        ' over both, even for the demo licence. For example, 50 - 12 in stock gives 38.
+        ' over both: 50 - 12 in stock gives 38. The demo licence always orders 1.
         Dim Qta As Integer = 1
         rs1.Open("select * from storico where tipomov=2 and idarticolo=" & idarticolo & " order by data desc limit 1", Conn, 3, 3)
         If Not rs1.BOF Then
             Qta = rs1("quantita").Value
         End If
         rs1.Close()
-        If Parametri("ragionesoc").Value Like "CLIENTEDEMO*" Then Qta = 1
         If rs("Scortamassima").Value <> 0 And rs("Scortamassima").Value - rs("esistenza1").Value > 0 Then
             Qta = rs("Scortamassima").Value - rs("esistenza1").Value
         End If
+        If Parametri("ragionesoc").Value Like "CLIENTEDEMO*" Then Qta = 1
 
 
         Dim idordineT As Long = 0
