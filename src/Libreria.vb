@@ -95,6 +95,7 @@ Partial Module mylibreria
         Dim TempFileInfo As FileInfo
         'riempie la list con elenco file
         MYListBox.Items.Clear()
+        MYListBox.DisplayMember = "Name"
 
         For Each TempFileInfo In MyFileInfo
             MYListBox.Items.Add(TempFileInfo)

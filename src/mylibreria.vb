@@ -445,12 +445,13 @@ Public Partial Module mylibreria
             griglia.Rows.Add()
             For Each Col As ADODB.Field In rst.Fields
                 If EsisteColonnaGriglia(griglia, Col.Name) Then
+                    Dim Colonna As String = griglia.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.Name.ToUpper = Col.Name.ToUpper).Name
                     If Col.Type = ADODB.DataTypeEnum.adDBDate Or Col.Type = ADODB.DataTypeEnum.adDBTimeStamp Then
-                        If IsDate(Col.Value) Then griglia.Item(Col.Name, Riga).Value = Format(Col.Value, "d")
+                        If IsDate(Col.Value) Then griglia.Item(Colonna, Riga).Value = Format(Col.Value, "d")
                     ElseIf Col.Type = ADODB.DataTypeEnum.adCurrency Then
-                        griglia.Item(Col.Name, Riga).Value = Format((Col.Value), SFormato)
+                        griglia.Item(Colonna, Riga).Value = Format((Col.Value), SFormato)
                     Else
-                        griglia.Item(Col.Name, Riga).Value = (Col.Value)
+                        griglia.Item(Colonna, Riga).Value = (Col.Value)
                     End If
                 End If
             Next
