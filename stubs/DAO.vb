@@ -1,17 +1,31 @@
 ' Stand-in for DAO, the Jet engine's COM library, which can't be had here. Only the members the
-' library calls.
+' library calls: a database's table list comes from mdb-tables (Debian's mdbtools).
 Namespace DAO
 
     Public Class DBEngine
         Public Function OpenDatabase(Name As String, Optional Options As Object = Nothing, Optional [ReadOnly] As Object = Nothing, Optional Connect As Object = Nothing) As Database
-            Throw New NotImplementedException()
+            Return New Database(Name)
         End Function
     End Class
 
     Public Class Database
+        Private ReadOnly Nome As String
+
+        Friend Sub New(nome As String)
+            Me.Nome = nome
+        End Sub
+
+        ''' <summary>The file's tables, system tables (MSys…) included, as Jet lists them.</summary>
         Public ReadOnly Property TableDefs As List(Of TableDef)
             Get
-                Throw New NotImplementedException()
+                Dim info As New ProcessStartInfo("mdb-tables", "-1 -S """ & Nome & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+                Using p As Process = Process.Start(info)
+                    Dim righe As String() = p.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim errore As String = p.StandardError.ReadToEnd()
+                    p.WaitForExit()
+                    If p.ExitCode <> 0 Then Throw New IOException("Unrecognized database format '" & Nome & "'. " & errore.Trim)
+                    Return righe.Select(Function(r) New TableDef With {.Name = r.Trim}).ToList()
+                End Using
             End Get
         End Property
     End Class
