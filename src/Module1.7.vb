@@ -188,16 +188,15 @@ Partial Module Module1
             End Select
 
             rtf.SelectedText = ct
+            html += ct
             i += ct.Length
 
         End While
 
-        ' Read before the restore below puts the original content back.
-        Dim testoritorno As String = rtf.Text
         rtf.SelectAll()
         rtf.SelectedRtf = ritorno
 
-        Return testoritorno
+        Return html & "</span></div>"
     End Function
 
     Public Sub StampaxlsxOld(ByVal mypath As String, ByVal myform As Form, Optional ByVal Nomestampante As String = "", Optional ByVal Salvainpdf As Boolean = False, Optional ByVal Nomefilepdf As String = "")
