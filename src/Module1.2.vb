@@ -16,7 +16,7 @@ Partial Module Module1
     Public Parametri As Recordset
     Public Cassan, Sottocassan As Integer
     Public ListaIdDaSelezionatoFrmElenco As New List(Of Long)
-    Private mscomm1 As SerialPort
+    Private mscomm1 As New SerialPort
 
     Public Sub SendDataToEcr(ByVal ListaComandi As List(Of String))
         Dim rsParamPc As New Recordset

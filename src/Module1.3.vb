@@ -27,7 +27,7 @@ Partial Module Module1
                     Dim encodedString As String
                     Dim EncodedSignature As Byte()
 
-                    encodedString = Encoding.Unicode.GetString(myarray)
+                    encodedString = Encoding.ASCII.GetString(myarray)
                     EncodedSignature = Convert.FromBase64String(encodedString)
                     System.IO.File.WriteAllBytes(My.Application.Info.DirectoryPath & "\xmltempA.xml", EncodedSignature)
                 Else

@@ -410,10 +410,11 @@ Partial Module Module1
         Myelencodsn = ""
 
         MyDrive = "Driver={MySQL ODBC 5.1 Driver}"
-        MyServer = "203.0.113.10"
-        MYDatabase = "DATABASE_NAME"
-        MyUsername = "DB_USER"
-        Mypassword = "DB_PASSWORD"
+        ' Server, database and credentials are this PC's settings in valoridefault.ini.
+        MyServer = Valoredefault("L", "PrestashopServer")
+        MYDatabase = Valoredefault("L", "PrestashopDatabase")
+        MyUsername = Valoredefault("L", "PrestashopUser")
+        Mypassword = Valoredefault("L", "PrestashopPassword")
         ' The string is also kept in the shared StringaConnessioneMySql. The caller owns the
         ' returned open connection and must close it.
         StringaConnessioneMySql = ""
