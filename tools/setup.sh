@@ -1,5 +1,6 @@
 #!/usr/bin/env bash
-# Installs what the library needs on Debian when missing (Mono, Xvfb, MariaDB, CUPS with a PDF queue),
+# Installs what the library and its tests need on Debian when missing (Mono, Xvfb, MariaDB, CUPS with
+# a PDF queue, and the local servers and tools the tests use),
 # starts MariaDB on 127.0.0.1:3306 and loads src/schema.sql into a fresh database "ralmero"
 # (user ralmero/ralmero), and starts CUPS with the default queue "PDF" (cups-pdf).
 set -euo pipefail
@@ -9,6 +10,12 @@ command -v mono >/dev/null || need+=(mono-complete)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server)
 command -v cupsd >/dev/null || need+=(cups cups-pdf)
+# Used by the tests: a serial pty pair, openssl, local FTP and SMTP servers, mdbtools.
+command -v socat >/dev/null || need+=(socat)
+command -v openssl >/dev/null || need+=(openssl)
+command -v mdb-tables >/dev/null || need+=(mdbtools)
+/usr/bin/python3 -c "import pyftpdlib" 2>/dev/null || need+=(python3-pyftpdlib)
+/usr/bin/python3 -c "import aiosmtpd" 2>/dev/null || need+=(python3-aiosmtpd)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
