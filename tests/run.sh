@@ -5,10 +5,11 @@ set -uo pipefail
 cd "$(dirname "$0")/.."
 bash tools/setup.sh || exit 1
 dotnet build tests/Tests.vbproj -nologo -v:q || exit 1
-runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+# The runner sits beside the tests, so that the application folder the library uses is the tests' own.
+cp -n ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* tests/bin/Debug/net48/
 export LANG=it_IT.UTF-8 MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
 out=$(mktemp)
-(cd tests/bin/Debug/net48 && xvfb-run -a mono "$runner" Tests.dll -noshadow -noappdomain) 2>&1 | grep -v "Gtk-WARNING\|fallback 'C' locale" | tee "$out"
+(cd tests/bin/Debug/net48 && xvfb-run -a mono xunit.console.exe Tests.dll -noshadow -noappdomain) 2>&1 | grep -v "Gtk-WARNING\|fallback 'C' locale" | tee "$out"
 summary=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" "$out" | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")
 errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$summary")

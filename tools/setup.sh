@@ -10,12 +10,11 @@ command -v mono >/dev/null || need+=(mono-complete)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server)
 command -v cupsd >/dev/null || need+=(cups cups-pdf)
-# Used by the tests: a serial pty pair, openssl, local FTP and SMTP servers, mdbtools.
+# Used by the tests: a serial pty pair, openssl, a local FTP server, mdbtools.
 command -v socat >/dev/null || need+=(socat)
 command -v openssl >/dev/null || need+=(openssl)
 command -v mdb-tables >/dev/null || need+=(mdbtools)
 /usr/bin/python3 -c "import pyftpdlib" 2>/dev/null || need+=(python3-pyftpdlib)
-/usr/bin/python3 -c "import aiosmtpd" 2>/dev/null || need+=(python3-aiosmtpd)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
