@@ -10,10 +10,11 @@ command -v mono >/dev/null || need+=(mono-complete)
 command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server)
 command -v cupsd >/dev/null || need+=(cups cups-pdf)
-# Used by the tests: a serial pty pair, openssl, a local FTP server, mdbtools.
+# Used by the tests: a serial pty pair, openssl, a local FTP server, mdbtools, pdftotext.
 command -v socat >/dev/null || need+=(socat)
 command -v openssl >/dev/null || need+=(openssl)
 command -v mdb-tables >/dev/null || need+=(mdbtools)
+command -v pdftotext >/dev/null || need+=(poppler-utils)
 /usr/bin/python3 -c "import pyftpdlib" 2>/dev/null || need+=(python3-pyftpdlib)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
