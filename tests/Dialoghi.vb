@@ -6,10 +6,15 @@ Imports System.Reflection
 ''' dialogs close themselves or the step closes them.
 ''' </summary>
 Public Class Dialoghi
+    Private Shared Attivo As Timer
+
+    ''' <summary>Starts the steps, in place of any an earlier call left over.</summary>
     Public Shared Sub Poi(ParamArray passi As (Chiave As String, Azione As Action(Of Form))())
         Dim coda As New Queue(Of (Chiave As String, Azione As Action(Of Form)))(passi)
         Dim fatti As New HashSet(Of Form)
+        Attivo?.Stop()
         Dim timer As New Timer With {.Interval = 100}
+        Attivo = timer
         Dim inizio As Date = Now
         AddHandler timer.Tick,
             Sub()
