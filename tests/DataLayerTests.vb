@@ -77,4 +77,60 @@ Public Class DataLayerTests
         EliminaNullTabella("composti")
         Assert.Equal(0L, CLng(Database.Valore("select count(*) from composti where idarticolo is null")))
     End Sub
+
+    <Fact>
+    Public Sub FormFilledFromARecordsetAndSavedBack()
+        Conn.Execute("insert into storico (codice, Note, quantita, TIPOVENDITA) values ('J3-RS', 'prima', 2, 0)")
+        Dim id As Long = CLng(Database.Valore("select max(idnum) from storico"))
+        Dim rs As New ADODB.Recordset
+        rs.Open("select * from storico where idnum=" & id, Conn, 3, 3)
+        Dim f As New Form
+        f.Controls.Add(New TextBox With {.Name = "Note"})
+        f.Controls.Add(New TextBox With {.Name = "quantita"})
+        f.Controls.Add(New CheckBox With {.Name = "TIPOVENDITA"})
+        LeggiCampiToForm(rs, f)
+        Assert.Equal("prima", f.Controls("Note").Text)
+        f.Controls("Note").Text = "dopo"
+        f.Controls("quantita").Text = "3,5"
+        CType(f.Controls("TIPOVENDITA"), CheckBox).Checked = True
+        ScriviCampiDaForm(rs, f)
+        rs.Update()
+        Assert.Equal("dopo 3.5000 1", Database.Valore("select concat_ws(' ', Note, quantita, TIPOVENDITA) from storico where idnum=" & id))
+
+        rs.Open("select * from storico where idnum=" & id, Conn, 3, 3)
+        Dim g As New Form
+        g.Controls.Add(New TextBox With {.Name = "Note"})
+        For Each campo As ADODB.Field In rs.Fields
+            Visualizzacampi(campo, g)
+        Next
+        Assert.Equal("dopo", g.Controls("Note").Text)
+        g.Controls("Note").Text = "ancora"
+        For Each campo As ADODB.Field In rs.Fields
+            Memorizzacampi(campo, g, "idnum")
+        Next
+        rs.Update()
+        Assert.Equal("ancora", Database.Valore("select Note from storico where idnum=" & id))
+
+        ' Text is emptied and the integer types zeroed; a decimal keeps its value.
+        SvuotaRecord(rs)
+        Assert.Equal({"", "0", "3,5000"}, {CStr(rs!Note.Value), CStr(rs!segno.Value), CStr(rs!quantita.Value)})
+        RecordVuoto(rs)
+        Assert.Equal("", CStr(rs!codice.Value))
+    End Sub
+
+    <Fact>
+    Public Sub RecordsShiftedAndLookedUp()
+        Conn.Execute("delete from causalimovimenti where id >= 900")
+        Conn.Execute("insert into causalimovimenti (id, descrizione) values (900, 'uno'), (901, 'due')")
+        TraslaMysql("causalimovimenti", Conn, "id", 900)
+        Assert.Equal(",uno,due", Database.Valore("select group_concat(coalesce(descrizione, '') order by id) from causalimovimenti where id >= 900"))
+        Assert.True(SeEsisteRecordMySql("causalimovimenti", Conn, "id", Database.Valore("select max(id) from causalimovimenti")))
+        Assert.False(SeEsisteRecordMySql("causalimovimenti", Conn, "id", 999))
+        PrimoCampoPrimoRecordScrivi("causalimovimenti", Conn, "tipomovimento", "'S'", "id=900")
+        Assert.Equal("S", PrimoCampoPrimoRecord("select tipomovimento from causalimovimenti where id=900"))
+        Assert.Equal("", PrimoCampoPrimoRecord("select tipomovimento from causalimovimenti where id=999"))
+        Conn.Execute("insert into clienti (ragione) values ('Cliente J4')")
+        Assert.Equal("Cliente J4", CodFortoRag(CInt(Database.Valore("select max(codice) from clienti"))))
+        Assert.Equal("", CodFortoRag(-1))
+    End Sub
 End Class
