@@ -11,13 +11,6 @@ Public Class ConnectionTests
 
     Private Shared ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "ralmero-connessioni")
 
-    Private Shared Function Comando(nome As String, argomenti As String) As Integer
-        Using p As Process = Process.Start(New ProcessStartInfo(nome, argomenti) With {.UseShellExecute = False, .WorkingDirectory = Cartella})
-            p.WaitForExit()
-            Return p.ExitCode
-        End Using
-    End Function
-
     <Fact>
     Public Sub FileUploadedByFtp()
         Directory.CreateDirectory(Path.Combine(Cartella, "ftp"))
@@ -69,8 +62,8 @@ Public Class ConnectionTests
         ' Padded until its Base64 form ends with "=", as the code takes that for Base64.
         Do
             File.WriteAllText(Path.Combine(Cartella, "fattura.xml"), xml)
-            Assert.Equal(0, Comando("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout chiave.pem -out cert.pem -subj /CN=prova -days 1"))
-            Assert.Equal(0, Comando("openssl", "smime -sign -binary -nodetach -in fattura.xml -signer cert.pem -inkey chiave.pem -outform DER -out fattura.xml.p7m"))
+            Servizio.Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout chiave.pem -out cert.pem -subj /CN=prova -days 1", Cartella)
+            Servizio.Esegui("openssl", "smime -sign -binary -nodetach -in fattura.xml -signer cert.pem -inkey chiave.pem -outform DER -out fattura.xml.p7m", Cartella)
             Dim der As Byte() = File.ReadAllBytes(Path.Combine(Cartella, "fattura.xml.p7m"))
             If Convert.ToBase64String(der).EndsWith("=") Then
                 File.WriteAllText(Path.Combine(Cartella, "fattura64.xml.p7m"), Convert.ToBase64String(der, Base64FormattingOptions.InsertLineBreaks))

@@ -7,17 +7,9 @@ Public Class MachineTests
         Database.Apri()
     End Sub
 
-    Private Shared Function Comando(nome As String, argomenti As String) As String
-        Using p As Process = Process.Start(New ProcessStartInfo(nome, argomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            Dim testo As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return testo.Trim()
-        End Using
-    End Function
-
     <Fact>
     Public Sub PrinterListedAndMadeDefault()
-        Comando("lpadmin", "-p PDF2 -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd")
+        Servizio.Esegui("lpadmin", "-p PDF2 -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd")
         Try
             Dim combo As New ComboBox
             RiempiStampanti(combo)
@@ -29,8 +21,8 @@ Public Class MachineTests
             Assert.Equal("PDF2", FnzAttualeStampanteDefault())
             Assert.False(FnzImpostaStampanteDefault("Nessuna"))
         Finally
-            Comando("lpoptions", "-d PDF")
-            Comando("lpadmin", "-x PDF2")
+            Servizio.Esegui("lpoptions", "-d PDF")
+            Servizio.Esegui("lpadmin", "-x PDF2")
         End Try
         Assert.Equal("PDF", FnzAttualeStampanteDefault())
     End Sub
@@ -70,7 +62,7 @@ Public Class MachineTests
         Assert.Equal(1 + byte6.Sum(), CInt(MacAddress()))
 
         Dim seriale As String = GetDriveSerialNumber()
-        Dim fsid As ULong = Convert.ToUInt64(Comando("stat", "-f -c %i " & Environment.GetFolderPath(Environment.SpecialFolder.Desktop)), 16)
+        Dim fsid As ULong = Convert.ToUInt64(Servizio.Esegui("stat", "-f -c %i " & Environment.GetFolderPath(Environment.SpecialFolder.Desktop)), 16)
         Assert.Equal(CInt((fsid Xor (fsid >> 32)) And &H7FFFFFFFUL).ToString("X2"), seriale)
         Assert.NotEqual("FFFFFFFF", seriale)
     End Sub

@@ -29,6 +29,17 @@ Public Class Servizio
         Throw New TimeoutException(programma & " did not start")
     End Sub
 
+    ''' <summary>Runs a program to its end and returns what it printed; it must succeed.</summary>
+    Public Shared Function Esegui(programma As String, argomenti As String, Optional cartella As String = "") As String
+        Using p As Process = Process.Start(New ProcessStartInfo(programma, argomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = cartella})
+            Dim errori = p.StandardError.ReadToEndAsync()
+            Dim testo As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New InvalidOperationException(programma & ": " & errori.Result)
+            Return testo.Trim()
+        End Using
+    End Function
+
     Public Shared Function PortaLibera() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
@@ -108,19 +119,12 @@ Public Class SmtpLocale
     Private Shared Function FileCertificato() As String
         Dim base As String = Path.Combine(Path.GetTempPath(), "ralmero-localhost")
         If Not File.Exists(base & ".pfx") Then
-            Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -days 2 -subj /CN=ralmero-" & Guid.NewGuid().ToString("N") & " -addext subjectAltName=DNS:localhost,IP:127.0.0.1 -keyout " & base & ".key -out " & base & ".crt")
-            Esegui("cert-sync", "--quiet --user " & base & ".crt")
-            Esegui("openssl", "pkcs12 -export -in " & base & ".crt -inkey " & base & ".key -out " & base & ".pfx -passout pass:ralmero -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1")
+            Servizio.Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -days 2 -subj /CN=ralmero-" & Guid.NewGuid().ToString("N") & " -addext subjectAltName=DNS:localhost,IP:127.0.0.1 -keyout " & base & ".key -out " & base & ".crt")
+            Servizio.Esegui("cert-sync", "--quiet --user " & base & ".crt")
+            Servizio.Esegui("openssl", "pkcs12 -export -in " & base & ".crt -inkey " & base & ".key -out " & base & ".pfx -passout pass:ralmero -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1")
         End If
         Return base & ".pfx"
     End Function
-
-    Private Shared Sub Esegui(programma As String, argomenti As String)
-        Using p As Process = Process.Start(New ProcessStartInfo(programma, argomenti) With {.UseShellExecute = False, .RedirectStandardError = True})
-            p.StandardError.ReadToEnd()
-            p.WaitForExit()
-        End Using
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Lavoro.Wait(10000)
