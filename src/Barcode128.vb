@@ -7,8 +7,6 @@ Namespace Barcodes
     Public Class Barcode128
 
         Public Enum BCEncoding
-            Code128A
-            Code128B
             Code128C
         End Enum
 
@@ -28,7 +26,7 @@ Namespace Barcodes
 
         Public Property BarWidth As Integer = 1
         Public Property ShowString As Boolean
-        Public Property Height As Integer = 30
+        Private Const Height As Integer = 30
         Private ReadOnly Codifica As BCEncoding
 
         Public Sub New(codifica As BCEncoding, aggiungiMargine As Boolean)
