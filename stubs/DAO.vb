@@ -18,14 +18,9 @@ Namespace DAO
         ''' <summary>The file's tables, system tables (MSys…) included, as Jet lists them.</summary>
         Public ReadOnly Property TableDefs As List(Of TableDef)
             Get
-                Dim info As New ProcessStartInfo("mdb-tables", "-1 -S """ & Nome & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-                Using p As Process = Process.Start(info)
-                    Dim righe As String() = p.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-                    Dim errore As String = p.StandardError.ReadToEnd()
-                    p.WaitForExit()
-                    If p.ExitCode <> 0 Then Throw New IOException("Unrecognized database format '" & Nome & "'. " & errore.Trim)
-                    Return righe.Select(Function(r) New TableDef With {.Name = r.Trim}).ToList()
-                End Using
+                Dim r = Esegui("mdb-tables", "-1 -S """ & Nome & """")
+                If r.Codice <> 0 Then Throw New IOException("Unrecognized database format '" & Nome & "'. " & r.Errori.Trim)
+                Return r.Uscita.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(t) New TableDef With {.Name = t.Trim}).ToList()
             End Get
         End Property
     End Class

@@ -18,11 +18,8 @@ Namespace Scripting
         End Function
 
         Friend Shared Function Stat(argomenti As String, percorso As String) As String
-            Using p As Process = Process.Start(New ProcessStartInfo("stat", argomenti & " """ & percorso & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-                Dim testo As String = p.StandardOutput.ReadToEnd().Trim()
-                p.WaitForExit()
-                Return If(p.ExitCode = 0, testo, "")
-            End Using
+            Dim r = Esegui("stat", argomenti & " """ & percorso & """")
+            Return If(r.Codice = 0, r.Uscita.Trim(), "")
         End Function
     End Class
 

@@ -25,11 +25,7 @@ Namespace System.Management
 
         Public Function InvokeMethod(methodName As String, args As Object()) As Object
             If methodName <> "SetDefaultPrinter" Then Throw New ManagementException("Method not found: " & methodName)
-            Using p As Process = Process.Start(New ProcessStartInfo("lpoptions", "-d """ & CStr(Me("name")) & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-                p.StandardOutput.ReadToEnd()
-                p.WaitForExit()
-                Return p.ExitCode
-            End Using
+            Return Esegui("lpoptions", "-d """ & CStr(Me("name")) & """").Codice
         End Function
     End Class
 
