@@ -271,12 +271,6 @@ Namespace ADODB
             Return c
         End Function
 
-        Public ReadOnly Property State As ObjectStateEnum
-            Get
-                Return If(Db Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
-            End Get
-        End Property
-
         Public ReadOnly Property BOF As Boolean
             Get
                 Return Righe.Count = 0 OrElse Posizione < 0
@@ -439,9 +433,6 @@ Namespace ADODB
             Get
                 Select Case CStr(Index).ToUpperInvariant
                     Case "ISAUTOINCREMENT" : Return New [Property] With {.Value = Colonna.AutoIncremento}
-                    Case "KEYCOLUMN" : Return New [Property] With {.Value = Colonna.Chiave}
-                    Case "BASETABLENAME" : Return New [Property] With {.Value = Colonna.Tabella}
-                    Case "BASECOLUMNNAME" : Return New [Property] With {.Value = Colonna.NomeBase}
                 End Select
                 Throw New IndexOutOfRangeException("Item cannot be found in the collection: " & CStr(Index))
             End Get

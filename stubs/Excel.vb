@@ -84,12 +84,6 @@ Namespace Microsoft.Office.Interop.Excel
             Me.Fogli = fogli.ToList()
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Fogli.Count
-            End Get
-        End Property
-
         ''' <summary>A sheet by its number, from 1, or by its name.</summary>
         Default Public ReadOnly Property Item(Index As Object) As Worksheet
             Get
