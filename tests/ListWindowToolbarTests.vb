@@ -31,7 +31,11 @@ Public Class ListWindowToolbarTests
                                        f.ToolStripButton1.PerformClick()
                                        x.Close()
                                    End Sub),
-                     ("PrintPreviewDialog", Sub(p) p.Close()))
+                     ("PrintPreviewDialog", Sub(p)
+                                                ' Painted once, as a user sees it: the preview draws its pages when it is first painted.
+                                                CType(p, PrintPreviewDialog).PrintPreviewControl.Refresh()
+                                                p.Close()
+                                            End Sub))
         f.ShowDialog()
         Assert.Equal("PDF", f.cmbstampanti.Text)
         Assert.True(pagine >= 4, "pages: " & pagine)

@@ -61,6 +61,8 @@ Public Class MachineTests
         Dim byte6 = IO.File.ReadAllText("/sys/class/net/" & scheda.Name & "/address").Trim().Split(":"c).Select(Function(h) Convert.ToInt32(h, 16))
         Assert.Equal(1 + byte6.Sum(), CInt(MacAddress()))
 
+        ' The user's desktop, which Windows always has.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Dim seriale As String = GetDriveSerialNumber()
         Dim fsid As ULong = Convert.ToUInt64(Servizio.Esegui("stat", "-f -c %i " & Environment.GetFolderPath(Environment.SpecialFolder.Desktop)), 16)
         Assert.Equal(CInt((fsid Xor (fsid >> 32)) And &H7FFFFFFFUL).ToString("X2"), seriale)

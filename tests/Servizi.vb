@@ -115,10 +115,10 @@ Public Class SmtpLocale
         End Using
     End Sub
 
-    ''' <summary>A certificate for localhost, made once and added to Mono's trusted ones.</summary>
+    ''' <summary>A certificate for localhost, made once a day (it is valid for two) and added to Mono's trusted ones.</summary>
     Private Shared Function FileCertificato() As String
         Dim base As String = Path.Combine(Path.GetTempPath(), "ralmero-localhost")
-        If Not File.Exists(base & ".pfx") Then
+        If Not File.Exists(base & ".pfx") OrElse File.GetLastWriteTime(base & ".pfx") < Now.AddDays(-1) Then
             Servizio.Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -days 2 -subj /CN=ralmero-" & Guid.NewGuid().ToString("N") & " -addext subjectAltName=DNS:localhost,IP:127.0.0.1 -keyout " & base & ".key -out " & base & ".crt")
             Servizio.Esegui("cert-sync", "--quiet --user " & base & ".crt")
             Servizio.Esegui("openssl", "pkcs12 -export -in " & base & ".crt -inkey " & base & ".key -out " & base & ".pfx -passout pass:ralmero -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1")

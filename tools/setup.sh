@@ -36,7 +36,7 @@ mariadb -e "drop database if exists ralmero; create database ralmero character s
   grant all on ralmero.* to 'ralmero'@'127.0.0.1'; grant all on ralmero.* to 'ralmero'@'localhost';"
 mariadb ralmero < src/schema.sql
 pgrep -x cupsd >/dev/null || cupsd
-for _ in $(seq 1 30); do lpstat -r >/dev/null 2>&1 && break; sleep 1; done
+for _ in $(seq 1 30); do LC_ALL=C lpstat -r | grep -qx "scheduler is running" && break; sleep 1; done
 if ! lpstat -p PDF >/dev/null 2>&1; then
   lpadmin -p PDF -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
 fi
