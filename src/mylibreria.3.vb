@@ -381,7 +381,7 @@ Partial Module mylibreria
     Public Sub ResetColonneGriglia(griglia As DataGridView)
 
         For Each mycol As DataGridViewColumn In griglia.Columns
-            If mycol.Width < 10 Then mycol.Width = 50
+            If mycol.Width < 10 Then mycol.Width = 50 : mycol.Visible = True
         Next
         MsgBox("Reset colonne completato", MsgBoxStyle.Information)
 

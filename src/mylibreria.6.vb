@@ -368,7 +368,7 @@ Partial Module mylibreria
 
     Public Sub SvuotaRecord(ByVal Da_Recordset As ADODB.Recordset)
         For Each fld As ADODB.Field In Da_Recordset.Fields
-            If fld.Attributes <> ADODB.FieldAttributeEnum.adFldFixed Then
+            If Not fld.Properties("IsAutoIncrement").Value Then
                 Select Case fld.Type
                     Case ADODB.DataTypeEnum.adVarWChar, ADODB.DataTypeEnum.adLongVarWChar
                         fld.Value = String.Empty

@@ -115,7 +115,7 @@ Public Partial Module mylibreria
                     Conn.Execute("update  `" & NomeSchemaMySql & "`.`" & nometabella & "` set `" & campo.Name & "`=0 where `" & campo.Name & "`  is null")
                 ElseIf campo.Type = DataTypeEnum.adTinyInt Or campo.Type = DataTypeEnum.adTinyInt Or campo.Type = DataTypeEnum.adBoolean Then
                     Conn.Execute("update  `" & NomeSchemaMySql & "`.`" & nometabella & "` set `" & campo.Name & "`=false where `" & campo.Name & "`  is null")
-                ElseIf campo.Type = DataTypeEnum.adDBTimeStamp Then
+                ElseIf campo.Type = DataTypeEnum.adDBTimeStamp Or campo.Type = DataTypeEnum.adDBDate Then
                 Else
                     Conn.Execute("update  `" & NomeSchemaMySql & "`.`" & nometabella & "` set `" & campo.Name & "`='' where `" & campo.Name & "`  is null")
 
@@ -145,7 +145,7 @@ Public Partial Module mylibreria
     Public Sub ResetColonne(griglia As DataGridView)
         For index = 0 To griglia.ColumnCount - 1
             ' Columns 5 pixels wide or narrower are widened to 30 so they become visible again.
-            If griglia.Columns(index).Width <= 5 Then griglia.Columns(index).Width = 30
+            If griglia.Columns(index).Width <= 5 Then griglia.Columns(index).Width = 30 : griglia.Columns(index).Visible = True
         Next
         MsgBox("Fatto", MsgBoxStyle.Information)
     End Sub

@@ -26,6 +26,14 @@ Public Class DataLayerTests
         Assert.Equal(120, g2.Columns(0).Width)
         Assert.False(g2.Columns(1).Visible)
         Assert.Equal(1L, CLng(Database.Valore("select count(*) from larghezzacolonne where descrizione='120|5'")))
+
+        ' Either reset widens the hidden column and shows it again.
+        Dim g3 = Griglia("Alfa job2", "Beta job2")
+        LeggilarghezzaColonne(g3)
+        Dialoghi.Poi(("MessageBox", Sub(m) Dialoghi.Rispondi(m, DialogResult.OK)), ("MessageBox", Sub(m) Dialoghi.Rispondi(m, DialogResult.OK)))
+        ResetColonne(g2)
+        ResetColonneGriglia(g3)
+        Assert.Equal({"30 True", "50 True"}, {g2.Columns(1).Width & " " & g2.Columns(1).Visible, g3.Columns(1).Width & " " & g3.Columns(1).Visible})
     End Sub
 
     <Fact>
@@ -76,6 +84,10 @@ Public Class DataLayerTests
         Conn.Execute("insert into composti (idarticolo) values (null)")
         EliminaNullTabella("composti")
         Assert.Equal(0L, CLng(Database.Valore("select count(*) from composti where idarticolo is null")))
+        ' A DATE column keeps its null, and the columns after it are still repaired.
+        Conn.Execute("insert into magazz (codice) values ('J5-NULL')")
+        EliminaNullTabella("magazz")
+        Assert.Equal({"1", ""}, {CStr(Database.Valore("select Datagiacenzainiziale is null from magazz where codice='J5-NULL'")), Database.Valore("select documentofile from magazz where codice='J5-NULL'")})
     End Sub
 
     <Fact>
@@ -111,9 +123,11 @@ Public Class DataLayerTests
         rs.Update()
         Assert.Equal("ancora", Database.Valore("select Note from storico where idnum=" & id))
 
-        ' Text is emptied and the integer types zeroed; a decimal keeps its value.
+        ' Text is emptied and the integer types zeroed; a decimal keeps its value, and the key stays.
         SvuotaRecord(rs)
         Assert.Equal({"", "0", "3,5000"}, {CStr(rs!Note.Value), CStr(rs!segno.Value), CStr(rs!quantita.Value)})
+        rs.Update()
+        Assert.Equal("", Database.Valore("select Note from storico where idnum=" & id))
         RecordVuoto(rs)
         Assert.Equal("", CStr(rs!codice.Value))
     End Sub
