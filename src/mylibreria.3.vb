@@ -96,7 +96,7 @@ Partial Module mylibreria
             Case 3
                 resDieci = "XXX"
             Case 4
-                resDieci = "XXXX"
+                resDieci = "XL"
             Case 5
                 resDieci = "L"
             Case 6
@@ -106,7 +106,7 @@ Partial Module mylibreria
             Case 8
                 resDieci = "LXXX"
             Case 9
-                resDieci = "LXXXX"
+                resDieci = "XC"
         End Select
         Select Case Mynumero Mod 10
             Case 1

@@ -25,7 +25,7 @@ Public Partial Module mylibreria
         Return False
     End Function
     Public Function SeEsisteBullzipPDFPrinter() As Boolean
-        Return False
+        Return EsisteStampante("Bullzip PDF Printer")
     End Function
     Public Function LeggiFileIni(Linee As String(), chiave As String) As String
         For Each riga In Linee

@@ -47,7 +47,7 @@ Public Class HelperTests
 
     <Fact>
     Public Sub TextHelpers()
-        Assert.Equal("XIV", Romano(14))
+        Assert.Equal({"XIV", "XLIX", "XCIV"}, {Romano(14), Romano(49), Romano(94)})
         Assert.Equal("ciao mondo", RC4(RC4("ciao mondo", "chiave"), "chiave"))
         Assert.Equal("900150983cd24fb0d6963f7d28e17f72", GetMd5Hash(MD5.Create(), "abc"))
         Assert.Equal("07", giust(7, "0", 2))
