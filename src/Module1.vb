@@ -21,7 +21,7 @@ Public Partial Module Module1
         Dim Outlook As Boolean = False
         ' The send loops need a running Outlook instance, so the method stops here unless an
         ' OUTLOOK process is found.
-        For Each p As Object In Process.GetProcesses
+        For Each p As Object In Process.GetProcessesByName("OUTLOOK")
             If p.PROCESSNAME = "OUTLOOK" Then Outlook = True
         Next
         If Not Outlook Then
@@ -69,7 +69,7 @@ Public Partial Module Module1
                     RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('PEC')", Conn, 3, 3)
                     Do While Not RSpath.EOF
                         If InStr(RSpath.Fields("indirizzo").Value, "@") > 0 Then
-                            cm = cm & RSpath.Fields("indirizzo").Value
+                            cm = cm & RSpath.Fields("indirizzo").Value & ";"
                         End If
                         RSpath.MoveNext()
                     Loop
@@ -81,7 +81,7 @@ Public Partial Module Module1
                         RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('EMAIL')", Conn, 3, 3)
                         Do While Not RSpath.EOF
                             If InStr(RSpath.Fields("indirizzo").Value, "@") > 0 Then
-                                cm = cm & RSpath.Fields("indirizzo").Value
+                                cm = cm & RSpath.Fields("indirizzo").Value & ";"
                             End If
                             RSpath.MoveNext()
                         Loop
@@ -227,7 +227,7 @@ Public Partial Module Module1
     ''' </summary>
     Function OutlookAperto() As Boolean
         OutlookAperto = False
-        For Each p As Object In Process.GetProcesses
+        For Each p As Object In Process.GetProcessesByName("OUTLOOK")
             If p.PROCESSNAME = "OUTLOOK" Then OutlookAperto = True
         Next
     End Function

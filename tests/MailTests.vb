@@ -39,7 +39,7 @@ Public Class MailTests
         File.WriteAllText(Path.Combine(Applicazione, "corpot.htm"), "<p>In allegato la lettera</p>")
         Conn.Execute("delete from protocollo") : Conn.Execute("delete from avvocati") : Conn.Execute("delete from avvocatiindirizzi") : Conn.Execute("delete from protocollooggetti")
         Conn.Execute("insert into avvocati (id, titolo, nominativo) values (1, 'Avv.', 'Rossi')")
-        Conn.Execute("insert into avvocatiindirizzi (idavvocato, tipo, indirizzo) values (1, 'pec', 'rossi@pec.it'), (1, 'email', 'rossi@mail.it')")
+        Conn.Execute("insert into avvocatiindirizzi (idavvocato, tipo, indirizzo) values (1, 'pec', 'rossi@pec.it'), (1, 'pec', 'rossi2@pec.it'), (1, 'email', 'rossi@mail.it')")
         Conn.Execute("insert into protocollooggetti (id, oggetto) values (1, 'Ricorso'), (2, 'Lettera')")
         Conn.Execute("insert into protocollo (id, idoggetto, idavvocato, data, progressivo, entrata, nomefile, email) values " &
                      "(1, 1, 1, '2026-12-01', 57, 1, 'ricorso.pdf', ''), (2, 2, 0, '2026-12-02', 58, 0, 'lettera.pdf', 'cliente@example.it'), (3, 1, 1, '2026-12-03', 59, 1, 'manca.pdf', '')")
@@ -55,7 +55,7 @@ Public Class MailTests
         End Using
         Dim mail = Posta()
         Assert.Equal(2, mail.Count)
-        Assert.Contains("To: rossi@pec.it", mail(0))
+        Assert.Contains("To: rossi@pec.it, rossi2@pec.it", mail(0))
         Assert.Contains("Subject: Ricorso", mail(0))
         Assert.Contains("Gentile Avv. Rossi, prot. 57 del 01/12/2026", mail(0))
         Assert.Contains("%PDF ricorso", mail(0))
