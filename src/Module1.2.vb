@@ -319,7 +319,8 @@ Partial Module Module1
                 ' The opening page size comes from page 1 of the first file. Every page then sets
                 ' its own size before NewPage.
                 pdfDocument = New iTextSharp.text.Document(pdfReader.GetPageSizeWithRotation(1), 18.0F, 18.0F, 18.0F, 18.0F)
-                pdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDocument, New System.IO.FileStream(outputPath, IO.FileMode.OpenOrCreate))
+                Dim pdfStream As New System.IO.FileStream(outputPath, IO.FileMode.Create)
+                pdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDocument, pdfStream)
 
                 'open the documents for reading/writing
                 With pdfDocument
@@ -363,6 +364,7 @@ Partial Module Module1
                 End While
 
                 pdfDocument.Close()
+                pdfStream.Close()
                 blnMergeSuccessful = True
             End If
 

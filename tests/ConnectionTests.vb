@@ -115,6 +115,8 @@ Public Class ConnectionTests
         If File.Exists(unito) Then File.Delete(unito)
         Assert.False(MergePdfFiles({uno}, unito))
         Assert.False(File.Exists(unito))
+        ' A second merge to the same path, over the longer file of the first.
+        Assert.True(MergePdfFiles({uno, due, uno}, unito))
         Assert.True(MergePdfFiles({uno, due}, unito))
         Dim risultato As New iTextSharp.text.pdf.PdfReader(unito)
         Assert.Equal(3, risultato.NumberOfPages)
