@@ -239,9 +239,9 @@ Partial Module Module1
                 e.Graphics.DrawString(a, drawFont, Brushes.Black, rectangle1, fs)
             End If
             If width_ia <> 0 Then
-                If System.IO.File.Exists(My.Application.Info.DirectoryPath & "\logoetichetta.png") Then
+                If System.IO.File.Exists(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "logoetichetta.png")) Then
                     Dim figuraetich As Image
-                    figuraetich = Image.FromFile(My.Application.Info.DirectoryPath & "\logoetichetta.png")
+                    figuraetich = Image.FromFile(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "logoetichetta.png"))
                     ' The logo keeps its aspect ratio. A 100x50 image drawn 56 pt wide is 28 pt
                     ' high.
                     Dim Rectangle12 As New RectangleF(xx + left_ia, yy + Top_ia, width_ia, (figuraetich.Size.Height * width_ia / figuraetich.Size.Width))

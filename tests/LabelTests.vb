@@ -48,8 +48,12 @@ Public Class LabelTests
         PercorsoArchivio = Path.Combine(Path.GetTempPath(), "ralmero-etichette")
         Directory.CreateDirectory(PercorsoArchivio)
         ' Margins 5 mm, 2 x 2 labels 70 x 40 mm apart, EAN 100 pt wide, three text lines,
-        ' price 12 pt at 65 mm right and 30 mm down, no extra line or picture.
-        File.WriteAllText(Path.Combine(PercorsoArchivio, "parameti"), "5" & vbCrLf & "5" & vbCrLf & "2" & vbCrLf & "2" & vbCrLf & "70" & vbCrLf & "40" & vbCrLf & "100" & vbCrLf & """x""" & vbCrLf & "8,8,8,0,0,0,0,0,0,0" & vbCrLf & "65" & vbCrLf & "30" & vbCrLf & "12" & vbCrLf & "1" & vbCrLf & "0,0,0,0" & vbCrLf & "0,0,0,0" & vbCrLf)
+        ' price 12 pt at 65 mm right and 30 mm down, no extra line, the logo 10 mm wide at 30 mm right and 25 mm down.
+        File.WriteAllText(Path.Combine(PercorsoArchivio, "parameti"), "5" & vbCrLf & "5" & vbCrLf & "2" & vbCrLf & "2" & vbCrLf & "70" & vbCrLf & "40" & vbCrLf & "100" & vbCrLf & """x""" & vbCrLf & "8,8,8,0,0,0,0,0,0,0" & vbCrLf & "65" & vbCrLf & "30" & vbCrLf & "12" & vbCrLf & "1" & vbCrLf & "0,0,0,0" & vbCrLf & "30,25,10,0" & vbCrLf)
+        Using logo As New Bitmap(100, 50)
+            Graphics.FromImage(logo).Clear(Color.Red)
+            logo.Save(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "logoetichetta.png"), Imaging.ImageFormat.Png)
+        End Using
         Conn.Execute("delete from etichettetemp1")
         Conn.Execute("insert into etichettetemp1 (codice, riga0, prezzo) values ('96385074', 'Vite', '1,50'), ('4006381333931', 'Dado', '0,20'), ('J15-3', 'Rondella', '0,10'), ('J15-4', 'Bullone', '2,00'), ('J15-5', 'Chiodo', '0,05')")
         Dim pagine As New List(Of Bitmap)
@@ -68,5 +72,7 @@ Public Class LabelTests
         Assert.Equal(2, pagine.Count)
         ' The first label's bars start after 5 mm (14 pt), 75 pixels at this page's 384 dpi.
         Assert.Equal("96385074", Decodifica(pagine(0), 60, 90))
+        ' The logo of the first label: 28 x 14 pt from (99, 85) pt, so its middle is near pixel (603, 491).
+        Assert.Equal(Color.Red.ToArgb(), pagine(0).GetPixel(603, 491).ToArgb())
     End Sub
 End Class
