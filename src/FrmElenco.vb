@@ -386,7 +386,7 @@ Public Class FrmElenco
 
             rec.Open("select * from fatturearticoli order by idnum desc  limit 1 ", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
-            griglia.CurrentRow.Cells("idnum").Value = rec.Fields("idnum").Value
+            If AppRec Then griglia.CurrentRow.Cells("idnum").Value = rec.Fields("idnum").Value
 
             rec.Close()
         End If

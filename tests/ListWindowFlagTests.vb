@@ -29,10 +29,13 @@ Public Class ListWindowFlagTests
         Conn.Execute("insert into fatturedati (nfattura_completo, datadoc) values ('7/B', '2026-11-02')")
         Dim doc As Long = CLng(Database.Valore("select max(idnumber) from fatturedati"))
         Conn.Execute("insert into fatturearticoli (numrecdati, codice, Descrizione, `Quantità`, prezzo_unitario) values (" & doc & ", 'X1', 'Bullone', 3, 2), (" & doc & ", 'X2', 'Rondella', 1, 1)")
+        ' The newest line of the table belongs to another document.
+        Conn.Execute("insert into fatturearticoli (numrecdati, codice, Descrizione) values (" & doc + 1000 & ", 'Y1', 'Altro')")
+        Dim altra As Long = CLng(Database.Valore("select max(idnum) from fatturearticoli"))
         Conn.Execute("insert into magazz (codice, descrizione) values ('J10', 'Articolo J10')")
         Dim art As Long = CLng(Database.Valore("select max(id) from magazz"))
         Conn.Execute("insert into storico (idarticolo, tipomov, TIPOVENDITA, data, quantita, IdNumberFattura) values (" & art & ", 52, 1, '2026-11-02', 3, " & doc & ")")
-        Dim titolo As String = ""
+        Dim titolo As String = "", edita As String = ""
         Dialoghi.Poi(("FrmElenco", Sub(f)
                                        Dialoghi.DoppioClic(Dialoghi.Campo(f, "griglia"), 2, 0)
                                        f.Close()
@@ -40,6 +43,13 @@ Public Class ListWindowFlagTests
                      ("FrmElenco", Sub(f)
                                        titolo = f.Text
                                        Dim g As DataGridView = Dialoghi.Campo(f, "griglia")
+                                       ' The first line's description edited twice, as the grid raises it.
+                                       For Each testo As String In {"Bullone M6", "Bullone M8"}
+                                           g.CurrentCell = g("Descrizione", 0)
+                                           g.CurrentCell.Value = testo
+                                           GetType(DataGridView).GetMethod("OnCellEndEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.CurrentCell.ColumnIndex, 0)})
+                                       Next
+                                       edita = Database.Valore("select Descrizione from fatturearticoli where numrecdati=" & doc & " and codice='X1'")
                                        g.CurrentCell = g(1, 0)
                                        Dialoghi.Premi(g, Keys.Delete)
                                        f.Close()
@@ -47,7 +57,9 @@ Public Class ListWindowFlagTests
                      ("MessageBox", AddressOf Si))
         VisualizzaElencoScarichi(art)
         Assert.StartsWith("Documento n. 7/B", titolo)
+        Assert.Equal("Bullone M8", edita)
         Assert.Equal({"X2"}, {Database.Valore("select group_concat(codice) from fatturearticoli where numrecdati=" & doc)})
+        Assert.Equal("Y1 Altro " & doc + 1000, Database.Valore("select concat_ws(' ', codice, Descrizione, numrecdati) from fatturearticoli where idnum=" & altra))
     End Sub
 
     <Fact>
