@@ -377,7 +377,7 @@ Partial Module Module1
             If Tot1 > Tot2 Then
                 .Item(6, A).Value = Format(Tot1 - Tot2, SFormato)
             Else
-                .Item(7, A).Value = Format(Tot1 - Tot2, SFormato)
+                .Item(7, A).Value = Format(Tot2 - Tot1, SFormato)
             End If
         End With
         FRisultati.ShowDialog()

@@ -60,6 +60,12 @@ Public Class ReportTests
         Assert.Equal("Cassa", righe(1)(5))
         Assert.Equal({"Totale", "150,00", "30,00"}, {righe(4)(2), righe(4)(6), righe(4)(7)})
         Assert.Equal({"Saldo", "120,00"}, {righe(5)(2), righe(5)(6)})
+
+        ' A ledger that ends in credit shows its balance as a positive figure under Avere.
+        Conn.Execute("insert into contregistrazioni (id, dataregistrazione, Note) values (4, '2026-03-10', 'reg 4')")
+        Conn.Execute("insert into contregistrazionidett (idregistrazione, codice, sottoconto, ImportoDare, ImportoAvere) values (4, '0201001', 0, 0, 30)")
+        Dim saldo = Griglia(Sub() Mastrino("0201001", "", "01/01/2026", "31/12/2026")).Last()
+        Assert.Equal({"Saldo", "", "30,00"}, {saldo(2), saldo(6), saldo(7)})
     End Sub
 
     <Fact>
