@@ -48,6 +48,11 @@ Public Class Dialoghi
         controllo.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(controllo, {New KeyEventArgs(tasto)})
     End Sub
 
+    ''' <summary>A grid's event raised as the grid raises it, through its protected On... method.</summary>
+    Public Shared Sub Evento(g As DataGridView, nome As String, argomento As EventArgs)
+        GetType(DataGridView).GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {argomento})
+    End Sub
+
     ''' <summary>A double-click on a grid cell, made current first.</summary>
     Public Shared Sub DoppioClic(griglia As DataGridView, colonna As Integer, riga As Integer)
         griglia.CurrentCell = griglia(colonna, riga)

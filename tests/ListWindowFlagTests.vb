@@ -47,7 +47,7 @@ Public Class ListWindowFlagTests
                                        For Each testo As String In {"Bullone M6", "Bullone M8"}
                                            g.CurrentCell = g("Descrizione", 0)
                                            g.CurrentCell.Value = testo
-                                           GetType(DataGridView).GetMethod("OnCellEndEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.CurrentCell.ColumnIndex, 0)})
+                                           Dialoghi.Evento(g, "OnCellEndEdit", New DataGridViewCellEventArgs(g.CurrentCell.ColumnIndex, 0))
                                        Next
                                        edita = Database.Valore("select Descrizione from fatturearticoli where numrecdati=" & doc & " and codice='X1'")
                                        g.CurrentCell = g(1, 0)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports RalmeRo.Module1
 
 Public Class TableEditorTests
@@ -6,15 +5,11 @@ Public Class TableEditorTests
         Database.Apri()
     End Sub
 
-    Private Shared Sub Evento(g As DataGridView, nome As String, argomento As EventArgs)
-        GetType(DataGridView).GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {argomento})
-    End Sub
-
     ''' <summary>A cell typed into and left, as the editor sees it.</summary>
     Private Shared Sub Scrivi(g As DataGridView, colonna As String, riga As Integer, valore As String)
         g.CurrentCell = g(colonna, riga)
         g.CurrentCell.Value = valore
-        Evento(g, "OnCellEndEdit", New DataGridViewCellEventArgs(g.Columns(colonna).Index, riga))
+        Dialoghi.Evento(g, "OnCellEndEdit", New DataGridViewCellEventArgs(g.Columns(colonna).Index, riga))
     End Sub
 
     <Fact>
@@ -32,7 +27,7 @@ Public Class TableEditorTests
                                             Scrivi(g, "Datagiacenzainiziale", 0, "05/03/2026")
                                             g.Rows.Add()
                                             Scrivi(g, "codice", g.RowCount - 2, "J11-4")
-                                            Evento(g, "OnUserDeletingRow", New DataGridViewRowCancelEventArgs(g.Rows(1)))
+                                            Dialoghi.Evento(g, "OnUserDeletingRow", New DataGridViewRowCancelEventArgs(g.Rows(1)))
                                             CType(Dialoghi.Campo(f, "Button1"), Button).PerformClick()
                                             f.Close()
                                         End Sub),
