@@ -59,13 +59,13 @@ Public Class ConnectionTests
     Public Sub InvoiceXmlOutOfASignedFile()
         Directory.CreateDirectory(Cartella)
         Dim xml As String = "<?xml version=""1.0"" encoding=""UTF-8""?><p:FatturaElettronica versione=""FPR12""><Numero>15</Numero></p:FatturaElettronica>"
-        ' Padded until its Base64 form ends with "=", as the code takes that for Base64.
+        ' Padded until its Base64 form ends with "=", as the code takes that for Base64, and the DER form doesn't.
         Do
             File.WriteAllText(Path.Combine(Cartella, "fattura.xml"), xml)
             Servizio.Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout chiave.pem -out cert.pem -subj /CN=prova -days 1", Cartella)
             Servizio.Esegui("openssl", "smime -sign -binary -nodetach -in fattura.xml -signer cert.pem -inkey chiave.pem -outform DER -out fattura.xml.p7m", Cartella)
             Dim der As Byte() = File.ReadAllBytes(Path.Combine(Cartella, "fattura.xml.p7m"))
-            If Convert.ToBase64String(der).EndsWith("=") Then
+            If Convert.ToBase64String(der).EndsWith("=") AndAlso der.Last() <> 61 Then
                 File.WriteAllText(Path.Combine(Cartella, "fattura64.xml.p7m"), Convert.ToBase64String(der, Base64FormattingOptions.InsertLineBreaks))
                 Exit Do
             End If
