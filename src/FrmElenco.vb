@@ -92,7 +92,7 @@ Public Class FrmElenco
         myHeight += rowHeight
         myFmt.Alignment = StringAlignment.Near
 
-        Do
+        Do While rowToPrint < griglia.RowCount - 1
             rowToPrint += 1
             xPos = CShort(leftMargin)
             For gPage = 0 To griglia.ColumnCount - 1
@@ -117,11 +117,12 @@ Public Class FrmElenco
                 rowToPrint = -1
                 prevPage = 0
                 Exit Sub
-            ElseIf myHeight > e.PageBounds.Height - 100 Then
+            ElseIf myHeight * CSng(zoomy.Text) > e.PageBounds.Height - 100 Then
                 e.HasMorePages = True
                 Exit Sub
             End If
         Loop
+        prevPage = 0
     End Sub
 
     Private Sub StampaToolStripButton_Click(sender As Object, e As EventArgs) Handles StampaToolStripButton.Click

@@ -537,26 +537,26 @@ Public Class ProgressCell
     Inherits DataGridViewImageCell
 
     Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle, ByVal valueTypeConverter As System.ComponentModel.TypeConverter, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, ByVal context As DataGridViewDataErrorContexts) As Object
-        Dim p As New Bitmap(Me.Size.Width, Me.Size.Height)
+        Dim p As New Bitmap(GetSize(rowIndex).Width, GetSize(rowIndex).Height)
 
         ' With no value the function returns Nothing and the cell shows no image.
-        If IsNothing(Me.Value) Then
+        If IsNothing(value) Then
             Exit Function
         End If
         Dim g As Graphics = Graphics.FromImage(p)
         Dim pct As Double = 0
         ' A value that is not numeric draws as 0 %.
-        Double.TryParse(Me.Value.ToString, pct)
+        Double.TryParse(value.ToString, pct)
         Dim str As String = pct.ToString & " %"
         Dim ArialBold As New System.Drawing.Font("Verdana", 10, FontStyle.Regular)
 
         Dim Width As Integer = CInt(g.MeasureString(str, ArialBold).Width)
         Dim Height As Integer = CInt(g.MeasureString(str, ArialBold).Height)
-        g.DrawRectangle(Pens.Black, 2, 2, Me.Size.Width - 6, Me.Size.Height - 6)
+        g.DrawRectangle(Pens.Black, 2, 2, GetSize(rowIndex).Width - 6, GetSize(rowIndex).Height - 6)
         ' The fill scales with the inner width. Example: a cell 106 px wide at 50 % fills
         ' (106-6)*50/100 = 50 px. Values are not clamped, so a value above 100 draws past the
         ' frame.
-        g.FillRectangle(Brushes.LightGreen, 3, 3, CInt((Me.Size.Width - 6) * pct / 100), Me.Size.Height - 7)
+        g.FillRectangle(Brushes.LightGreen, 3, 3, CInt((GetSize(rowIndex).Width - 6) * pct / 100), GetSize(rowIndex).Height - 7)
         Dim rectF1 As New RectangleF(0, 0, p.Width, p.Height)
         Dim format As New StringFormat
         format.Alignment = StringAlignment.Center

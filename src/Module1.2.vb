@@ -76,7 +76,11 @@ Partial Module Module1
 
                             mscomm1.ReadTimeout = 100
                             Dim ValoreXoffDecimale As Integer
-                            ValoreXoffDecimale = mscomm1.ReadChar
+                            Try
+                                ValoreXoffDecimale = mscomm1.ReadChar
+                            Catch ex As TimeoutException
+                                Continue Do
+                            End Try
                             ' Each of the bytes 3, 7, 21 or 24 received from the register is
                             ' answered with byte 6.
                             If ValoreXoffDecimale = 3 Or ValoreXoffDecimale = 7 Or ValoreXoffDecimale = 21 Or ValoreXoffDecimale = 24 Then
@@ -86,10 +90,11 @@ Partial Module Module1
                         Loop
                     End If
                 Next
-                mscomm1.Close()
 
             Catch ex As Exception
                 MsgBox(ex.Message, vbCritical)
+            Finally
+                mscomm1.Close()
             End Try
         End If
 

@@ -118,8 +118,9 @@ Partial Module Module1
                 For myAPi = 1 To 4
                     j = InStr(MyA, Chr(myAPi), CompareMethod.Binary)
                     If j > 0 Then
-                        ' Pass one removes a control character together with the two characters
-                        ' after it, but only when the last of those three is also code 4 or lower.
+                        ' Pass one removes a control character together with the three characters
+                        ' after it (a chunk header such as 04 82 03 E8), but only when the second
+                        ' of those three is also code 4 or lower.
                         ' Each pass handles only the first match for each of codes 1 to 4, so the
                         ' loop runs until a pass removes nothing.
                         If Asc(Mid(MyA, j + 2, 1)) <= 4 Then
@@ -134,8 +135,9 @@ Partial Module Module1
             While 1 = 1
                 myCancella = False
                 For myAPi = 1 To 4
-                    ' Pass two removes any single character with code 1 to 4 that pass one left
-                    ' behind, one occurrence per code each pass, until none remain.
+                    ' Pass two removes any character with code 1 to 4 that pass one left behind,
+                    ' with the character after it (a chunk header such as 04 41), one occurrence
+                    ' per code each pass, until none remain.
                     j = InStr(MyA, Chr(myAPi), CompareMethod.Binary)
                     If j > 0 Then
                         MyA = MyA.Substring(0, j - 1) & MyA.Substring(j + 1)

@@ -334,9 +334,9 @@ Partial Module Module1
 
         Dim campiid As Long
 
-        ' A detail row with the same item code in any order is overwritten, which moves it to this
-        ' order and resets its quantity. Otherwise the idpos comes from RecordVuotoMysql.
-        rs1.Open("select * from ordinidett where codice='" & Rp(rs("Codice").Value) & "'", Conn, 3, 3)
+        ' This order's detail row with the same item code is overwritten, which resets its quantity.
+        ' Otherwise the idpos comes from RecordVuotoMysql.
+        rs1.Open("select * from ordinidett where codice='" & Rp(rs("Codice").Value) & "' and IdOrdine=" & idordineT, Conn, 3, 3)
         If rs1.BOF Then
             campiid = RecordVuotoMysql("ordinidett", Conn, "idpos", 0)
         Else

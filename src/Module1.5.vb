@@ -169,12 +169,12 @@ Partial Module Module1
                 If Nulloto0(![Quantità2]) <> 0 Then
                     myqta = Nulloto0(!Quantità2)
                 End If
-                FRisultati.griglia.Item("Prezzo tot.", iriga).Value = Format(!prezzo_unitario * myqta, SFormato)
                 FRisultati.griglia.Item("aliquota", iriga).Value = !aliquota
 
                 Dim PrezzoTot As Single
                 PrezzoTot = Arrot(myqta * CSng(Nulloto0(![prezzo_unitario])) * (1 - Nulloto0(!sconto1) / 100) * (1 - Nulloto0(!sconto2) / 100) - Nulloto0(!ScontoValore), NDecL, 0)
                 TotPrezzoDoc = TotPrezzoDoc + PrezzoTot
+                FRisultati.griglia.Item("Prezzo tot.", iriga).Value = Format(PrezzoTot, SFormato)
 
                 .MoveNext()
 
@@ -305,7 +305,7 @@ Partial Module Module1
                 .Item(2, A).Value = RST!contcausalidescrizione
                 .Item(3, A).Value = NullotoVuoto(RST!datadocumento)
                 .Item(4, A).Value = NullotoVuoto(RST!numerodocumento)
-                .Item(9, A).Value = NullotoVuoto(Trim(RST!Note))
+                .Item(9, A).Value = Trim(NullotoVuoto(RST!Note))
                 .Item(10, A).Value = NullotoVuoto(RST!NomeUtente)
                 .Item(11, A).Value = NullotoVuoto(RST!idprovenienza)
 

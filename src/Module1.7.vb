@@ -52,6 +52,7 @@ Partial Module Module1
         End If
 
         myreg.SetValue("UseAutosave", "1")
+        myreg.SetValue("UseAutosaveDirectory", "1")
         myreg.SetValue("AutosaveFormat", 0)
         myreg.SetValue("AutosaveDirectory", directory)
         myreg.SetValue("AutosaveFilename", filename)
@@ -86,12 +87,15 @@ Partial Module Module1
             BartUseAutosave = myreg.GetValue("BartUseAutosave")
             BartAutosaveFormat = myreg.GetValue("BartAutosaveFormat")
 
-            myreg.SetValue("UseAutosaveDirectory", BartUseAutosaveDirectory)
-            myreg.SetValue("UseAutosave", BartUseAutosave)
-            myreg.SetValue("AutosaveFormat", BartAutosaveFormat)
-            myreg.SetValue("AutosaveDirectory", BartAutosaveDirectory)
-            myreg.SetValue("AutosaveFilename", BartAutosaveFilename)
-            myreg.SetValue("AutosaveStartStandardProgram", BartAutosaveStartStandardProgram)
+            ' The Bart* backup exists only when PdfcreatorModifyOpzion found the values to save.
+            If Not IsNothing(BartUseAutosaveDirectory) Then
+                myreg.SetValue("UseAutosaveDirectory", BartUseAutosaveDirectory)
+                myreg.SetValue("UseAutosave", BartUseAutosave)
+                myreg.SetValue("AutosaveFormat", BartAutosaveFormat)
+                myreg.SetValue("AutosaveDirectory", BartAutosaveDirectory)
+                myreg.SetValue("AutosaveFilename", BartAutosaveFilename)
+                myreg.SetValue("AutosaveStartStandardProgram", BartAutosaveStartStandardProgram)
+            End If
 
 
             ' These writes replace five of the values just restored; only UseAutosaveDirectory

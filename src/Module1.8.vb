@@ -54,6 +54,8 @@ Partial Module Module1
         ' upper-cased above, so "Codice" also matches.
         If colonne(0) <> "CODICE" Or Not colonne.Contains("DESCRIZIONE") Then
             'occorre necessariamente prevedere come prima colonna il codice che sarà la chiave con la quale incrociare il file excel con l'anagrafica articolo presente già in archivio
+            XlAppExcel.Workbooks.Close()
+            XlAppExcel.Quit()
             Return False
         End If
 
@@ -62,7 +64,9 @@ Partial Module Module1
         TotRighe = xlWSht.UsedRange.Rows.Count
         'occorre scrivere un messaggio con il numero di righe che sono presenti nel file excel con il quale chiedere se si vuole effettuare o no l'importazione
         If MsgBox("Numero righe da elaborare per creazione anagrafica articolo " & TotRighe - 1 & vbCrLf & "Continuare?", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = vbNo Then
-            ' Declining returns the default False, and the workbook stays open.
+            ' Declining returns the default False.
+            XlAppExcel.Workbooks.Close()
+            XlAppExcel.Quit()
             Exit Function
         End If
 

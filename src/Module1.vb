@@ -89,7 +89,7 @@ Public Partial Module Module1
                     End If
                     If cm <> "" Then
                         item.To = cm
-                        item.Subject = RS.Fields("dd").Value
+                        item.Subject = NullotoVuoto(RS.Fields("dd").Value)
                         ' Incoming documents use corpoe.htm, the rest corpou.htm; if the template
                         ' cannot be read, the body stays empty and the mail is still sent.
                         If RS.Fields("entrata").Value Then
@@ -136,12 +136,12 @@ Public Partial Module Module1
                         attachment = attachments.Add(chernet, , displayName + 1, allegato)
                         Try
                             ' The flag is set only after Send returns, so a failed send is tried
-                            ' again on the next run. Only SmtpException is caught here.
+                            ' again on the next run.
                             item.Send()
                             contam = contam + 1
                             RS.Fields("emailinviata").Value = True
                             RS.Update()
-                        Catch ex As SmtpException
+                        Catch ex As Exception
 
                         End Try
 
@@ -179,7 +179,7 @@ Public Partial Module Module1
                 cm = RS.Fields("email").Value
 
                 item.To = cm
-                item.Subject = RS.Fields("dd").Value
+                item.Subject = NullotoVuoto(RS.Fields("dd").Value)
                 Try
                     ' The outgoing template is used as it is, with no placeholder replacement.
                     Using leggi As New StreamReader(My.Application.Info.DirectoryPath & "\corpot.htm")
@@ -209,7 +209,7 @@ Public Partial Module Module1
                     contam = contam + 1
                     RS.Fields("emailinviata").Value = True
                     RS.Update()
-                Catch ex As SmtpException
+                Catch ex As Exception
 
                 End Try
                 attachment = Nothing

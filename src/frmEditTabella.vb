@@ -64,7 +64,7 @@ Public Class frmEditTabella
             griglia.Rows.Add()
             For Each f In t_rs.Fields
                 If f.Type = ADODB.DataTypeEnum.adBoolean Then
-                    griglia(f.Name, i).Value = IIf(CBool(f.Value), 1, 0)
+                    griglia(f.Name, i).Value = IIf(Not IsDBNull(f.Value) AndAlso CBool(f.Value), 1, 0)
                 Else
                     griglia(f.Name, i).Value = f.Value.ToString
                 End If

@@ -132,10 +132,10 @@ Public NDec As Decimal
         End If
         If .Fields("Quantità").Value <> 0 Then
           ImponibileRiga = .Fields("Quantità").Value * netto
-          ImponibileRigaLordo = .Fields("Quantità").Value * netto
+          ImponibileRigaLordo = .Fields("Quantità").Value * netto * (1 + impostatot / 100)
         Else
           ImponibileRiga = netto
-          ImponibileRigaLordo = netto
+          ImponibileRigaLordo = netto * (1 + impostatot / 100)
         End If
 
         ImponibileTotale = ImponibileTotale + ImponibileRiga
@@ -205,7 +205,7 @@ Public NDec As Decimal
     Dim NomePagina As String = "?pwd=YOUR_PASSWORD&strconn=" & Stringaconnessione & "&stringasql=" & MyQuery
     Dim Indirizzo As String = MyPaginaServizio + NomePagina
 
-    Dim myUri As New System.Uri(MyPaginaServizio & "?pwd=YOUR_PASSWORD&strconn=" & Stringaconnessione & "&stringasql=" & MyQuery)
+    Dim myUri As New System.Uri(MyPaginaServizio & "?pwd=YOUR_PASSWORD&strconn=" & Uri.EscapeDataString(Stringaconnessione) & "&stringasql=" & Uri.EscapeDataString(MyQuery))
     Dim myWebClient As System.Net.WebRequest = System.Net.WebRequest.Create(myUri)
 
     ' Get a WebResponse from the WebRequest.
@@ -220,11 +220,15 @@ Public NDec As Decimal
 
     bytesrcv = myResponseStream.Read(RcvStr, 0, Numero)
     Dim retStr As New Text.StringBuilder("")
+    Dim decodifica As Text.Decoder = System.Text.Encoding.UTF8.GetDecoder
+    Dim caratteri(Numero) As Char
 
     While (bytesrcv <> 0)
-      retStr.Append(System.Text.Encoding.ASCII.GetString(RcvStr, 0, bytesrcv))
+      retStr.Append(caratteri, 0, decodifica.GetChars(RcvStr, 0, bytesrcv, caratteri, 0))
       bytesrcv = myResponseStream.Read(RcvStr, 0, Numero)
     End While
+    myResponseStream.Close()
+    myWebResponse.Close()
 
     Return (retStr.ToString)
 
@@ -546,10 +550,10 @@ Public NDec As Decimal
         ElseIf Campo.Type = DataTypeEnum.adBoolean Then
           If TypeOf Controllo Is RadioButton Then
             Dim r = DirectCast(Controllo, RadioButton)
-            r.Checked = Campo.Value
+            r.Checked = IIf(Not IsDBNull(Campo.Value), Campo.Value, 0)
           Else
             Dim chb = DirectCast(Controllo, CheckBox)
-            chb.Checked = Campo.Value
+            chb.Checked = IIf(Not IsDBNull(Campo.Value), Campo.Value, 0)
           End If
 
         Else
@@ -574,7 +578,7 @@ Public NDec As Decimal
       If Campo.GetName(i).ToUpper = Nome Then
         Controllo = c
 
-        If Campo.GetFieldType(i) Is GetType(Boolean) Then
+        If Campo.GetFieldType(i) Is GetType(Boolean) AndAlso TypeOf Controllo Is CheckBox Then
           Dim chb = DirectCast(Controllo, CheckBox)
 
           chb.Checked = CBool(Campo.Item(i))

@@ -263,7 +263,7 @@ Partial Module mylibreria
 
                         ElseIf mycampo.Type = 16 Or mycampo.Type = 11 Then
 
-                            sql &= "," & caratt & mycampo.name & caratt2 & "=" & DaRec.Fields(mycampo.Name).Value
+                            sql &= "," & caratt & mycampo.name & caratt2 & "=" & If(IsDBNull(DaRec.Fields(mycampo.Name).Value), "null", DaRec.Fields(mycampo.Name).Value)
                         Else
 
                             If mycampo.Name <> "condition" Then sql &= "," & caratt & mycampo.Name & caratt2 & "='" & Rp(DaRec.Fields(mycampo.Name).Value.ToString) & "'"
@@ -464,7 +464,7 @@ Partial Module mylibreria
                         With Mycontrollo
                             If TypeName(Mycontrollo) = "RadioButton" Or TypeName(Mycontrollo) = "CheckBox" Then
                                 If TypeName(Mycontrollo) = "RadioButton" Then
-                                    DirectCast(Mycontrollo, RadioButton).Checked = mycampo.Value
+                                    DirectCast(Mycontrollo, RadioButton).Checked = IIf(Not IsDBNull(mycampo.Value), mycampo.Value, 0)
                                 Else
                                     DirectCast(Mycontrollo, CheckBox).Checked = IIf(Not IsDBNull(mycampo.Value), mycampo.Value, 0)
                                 End If

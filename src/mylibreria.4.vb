@@ -299,7 +299,7 @@ Partial Module mylibreria
                 ListaEsclusi.Add(N)
             Next
             If Not ListaEsclusi.Contains(Nomecampo) Then
-                Dim Listavalori As List(Of String) = CampiCompresiTra(riga, "<" & Nomecampo & ">", "</" & Nomecampo & ">")
+                Dim Listavalori As List(Of String) = CampiCompresiTra(TestoClipBoard, "<" & Nomecampo & ">", "</" & Nomecampo & ">")
                 Dim Valore As String = ""
                 If Listavalori.Count > 0 Then
                     Valore = Listavalori(0)

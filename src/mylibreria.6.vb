@@ -49,7 +49,7 @@ Partial Module mylibreria
         percorso_temp = percorso_temp & "\" & adessorovescio() & "_" & IdentificativoPc
         ' Replacements are made on a copy in a "temp" folder next to the template, so the template
         ' itself is never changed.
-        File.Copy(mypath, percorso_temp)
+        File.Copy(mypath, percorso_temp, True)
 
         Dim mydoc As Microsoft.Office.Interop.Word.Document = appWd.Documents.Open(percorso_temp)
 
@@ -162,12 +162,12 @@ Partial Module mylibreria
                                 'INSERIMENTO RIGHE DA DATAGRID SE CI SONO RIGHE DI DETTAGLIO
                                 For jx = 0 To NumeroRighe - 1
                                     'Aggiunge una nuova riga
-                                    If rigacampo + jx > tab.Rows.Count - rigacampo + 1 + 1 Then
+                                    If rigacampo + jx > tab.Rows.Count Then
                                         tab.Rows.Add()
                                     End If
 
                                     For i = 0 To Campiinseriti.Count - 1
-                                        If Campiinseriti(i) > 0 Then
+                                        If Campiinseriti(i) > 0 AndAlso Campiinseriti(i) <= ColonneVisibili.Count Then
                                             Dim colonnagiusta As Integer = ColonneVisibili(Campiinseriti(i) - 1)
                                             If colonnagiusta >= 0 And colonnagiusta <= dgv.ColumnCount - 1 Then
                                                 tab.Cell(rigacampo + jx, i + 1).Range.Text = dgv.Rows(jx).Cells(colonnagiusta).Value
@@ -290,7 +290,7 @@ Partial Module mylibreria
         Dim at1 As String = NullotoVuoto(at)
 
         If nn = 0 Then Return ""
-        If VarType(at) = VariantType.String Then
+        If VarType(at) = VariantType.String OrElse Not IsNumeric(at) Then
             ritorno = at1
         Else
             ' Str puts a leading space before a positive number, so 5 becomes " 5" before padding.
@@ -314,7 +314,7 @@ Partial Module mylibreria
         Dim at1 As String = NullotoVuoto(at)
 
         If nn = 0 Then Return ""
-        If VarType(at) = VariantType.String Then
+        If VarType(at) = VariantType.String OrElse Not IsNumeric(at) Then
             ritorno = at1
         Else
             ritorno = Str(at1)

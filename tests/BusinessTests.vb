@@ -32,11 +32,12 @@ Public Class BusinessTests
         Conn.Execute("insert into fatturedati (nfattura_completo) values ('13/C')")
         Dim doc As Long = CLng(Database.Valore("select max(idnumber) from fatturedati"))
         Conn.Execute("insert into fatturearticoli (numrecdati, `Quantità`, prezzo_unitario, sconto1, aliquota) values (" & doc & ", 2, 12.20, 0, 22), (" & doc & ", 1, 24.40, 50, 22)")
-        Assert.Equal(30D, Math.Round(RicalcolaTotaledocumento(doc), 2))
+        ' Prices with VAT: 20 + 10 taxable and 6,60 VAT.
+        Assert.Equal(36.6D, Math.Round(RicalcolaTotaledocumento(doc), 2))
         Conn.Execute("update parametri set TRATTAMENTOIVAADEBITO=1")
         Parametri.Open("select * from parametri", Conn, 3, 3)
         Try
-            Assert.Equal(36.6D, Math.Round(RicalcolaTotaledocumento(doc), 2))
+            Assert.Equal(44.65D, Math.Round(RicalcolaTotaledocumento(doc), 2))
         Finally
             Conn.Execute("update parametri set TRATTAMENTOIVAADEBITO=0")
             Parametri.Open("select * from parametri", Conn, 3, 3)
@@ -70,6 +71,8 @@ Public Class BusinessTests
         Conn.Execute("insert into magazz (codice, descrizione, codfornitore, costo, Scortamassima, esistenza1, um1) values ('J14', 'Articolo J14', " & forn & ", 4.5, 0, 12, 'PZ')")
         Dim art As Long = CLng(Database.Valore("select max(id) from magazz"))
         Conn.Execute("insert into storico (idarticolo, tipomov, data, quantita) values (" & art & ", 2, '2026-05-01', 7)")
+        ' The same item in an earlier order keeps its line.
+        Conn.Execute("insert into ordinidett (IdOrdine, codice, `Quantità`) values (-7, 'J14', 99)")
         Assert.EndsWith("Quantità: 7", InserisciinDaOrdinare(art))
         Conn.Execute("update magazz set Scortamassima=50 where id=" & art)
         Assert.Equal("Articolo inserito nell'ordine n. -" & forn & " del fornitore Fornitore J14 - Quantità: 38", InserisciinDaOrdinare(art))
@@ -85,6 +88,7 @@ Public Class BusinessTests
         InserisciinDaOrdinare(art)
         Dim ordine As Long = CLng(Database.Valore("select id from ordini where numero=-" & forn))
         Assert.Equal("1 38.0000 4.5000", Database.Valore("select concat(count(*), ' ', max(`Quantità`), ' ', max(prezzo_unitario)) from ordinidett where codice='J14' and IdOrdine=" & ordine))
+        Assert.Equal("99.0000", Database.Valore("select group_concat(`Quantità`) from ordinidett where codice='J14' and IdOrdine=-7"))
 
         Dim codice As String = PrimoCodiceaBarredisponibile()
         Assert.Matches("^[0-9]{13}$", codice)

@@ -43,13 +43,13 @@ Public Class ConnectionTests
                 For i As Integer = 1 To 2
                     Dim c As HttpListenerContext = server.GetContext()
                     Dim corpo As String = New StreamReader(c.Request.InputStream).ReadToEnd()
-                    Dim testo As Byte() = Encoding.ASCII.GetBytes(c.Request.HttpMethod & " " & c.Request.QueryString("stringasql") & corpo)
+                    Dim testo As Byte() = Encoding.UTF8.GetBytes(c.Request.HttpMethod & " " & c.Request.QueryString("stringasql") & corpo)
                     c.Response.OutputStream.Write(testo, 0, testo.Length)
                     c.Response.Close()
                 Next
             End Sub)
         Assert.Equal("POST {""a"":1}", SendRequest(New Uri("http://127.0.0.1:" & porta & "/api"), Encoding.UTF8.GetBytes("{""a"":1}"), "application/json", "POST"))
-        Assert.Equal("GET select 1", SqlRemoto("http://127.0.0.1:" & porta & "/servizio.asp", "archivio.mdb", "select 1"))
+        Assert.Equal("GET select 1 from città where a='x&y=1' and b like '#5%'", SqlRemoto("http://127.0.0.1:" & porta & "/servizio.asp", "archivio.mdb", "select 1 from città where a='x&y=1' and b like '#5%'"))
         risposte.Wait()
         server.Stop()
         Assert.False(HaveInternetConnection())

@@ -106,13 +106,16 @@ Public Class ControlHelperTests
         Dim f As New Form
         f.Controls.Add(New TextBox With {.Name = "ragione", .Text = "Rossi"})
         f.Controls.Add(New TextBox With {.Name = "citta", .Text = "Roma"})
+        f.Controls.Add(New TextBox With {.Name = "indirizzo", .Multiline = True, .Text = "Via Po 1" & vbCrLf & "00100"})
         CopiaCampiForm(f)
         Assert.Contains("<ragione>Rossi</ragione>", Clipboard.GetText())
         Dim g As New Form
         g.Controls.Add(New TextBox With {.Name = "ragione"})
         g.Controls.Add(New TextBox With {.Name = "citta", .Text = "Milano"})
+        g.Controls.Add(New TextBox With {.Name = "indirizzo", .Multiline = True})
         IncollaCampiForm(g, {"citta"})
         Assert.Equal("Rossi", g.Controls("ragione").Text)
+        Assert.Equal("Via Po 1" & vbCrLf & "00100", g.Controls("indirizzo").Text)
         Assert.Equal("Milano", g.Controls("citta").Text)
     End Sub
 End Class

@@ -70,6 +70,13 @@ Public Class DataLayerTests
         Assert.Equal("Vite M6", Database.Valore("select descrizione from magazz where id=" & a))
         Assert.Equal(1.25D, CDec(Database.Valore("select costo from magazz where id=" & a)))
         Assert.Equal(New Date(2026, 3, 5), Database.Valore("select Datagiacenzainiziale from magazz where id=" & a))
+
+        ' A null boolean is copied as null.
+        Conn.Execute("insert into storico (codice, TIPOVENDITA) values ('J4-NULL', null)")
+        Dim vendita As Long = CLng(Database.Valore("select max(idnum) from storico"))
+        Dim copia As Long = RecordVuotoMysql("storico", Conn, "idnum", 0)
+        CopiaRecordMySql("storico", "storico", Conn, "idnum", vendita, copia)
+        Assert.Equal("J4-NULL 1", Database.Valore("select concat_ws(' ', codice, TIPOVENDITA is null) from storico where idnum=" & copia))
     End Sub
 
     <Fact>
@@ -92,7 +99,8 @@ Public Class DataLayerTests
 
     <Fact>
     Public Sub FormFilledFromARecordsetAndSavedBack()
-        Conn.Execute("insert into storico (codice, Note, quantita, TIPOVENDITA) values ('J3-RS', 'prima', 2, 0)")
+        ' A radio button bound to a null boolean is left unchecked.
+        Conn.Execute("insert into storico (codice, Note, quantita, TIPOVENDITA, flagelencooperazionivenditaincassato) values ('J3-RS', 'prima', 2, 0, null)")
         Dim id As Long = CLng(Database.Valore("select max(idnum) from storico"))
         Dim rs As New ADODB.Recordset
         rs.Open("select * from storico where idnum=" & id, Conn, 3, 3)
@@ -100,6 +108,7 @@ Public Class DataLayerTests
         f.Controls.Add(New TextBox With {.Name = "Note"})
         f.Controls.Add(New TextBox With {.Name = "quantita"})
         f.Controls.Add(New CheckBox With {.Name = "TIPOVENDITA"})
+        f.Controls.Add(New RadioButton With {.Name = "flagelencooperazionivenditaincassato"})
         LeggiCampiToForm(rs, f)
         Assert.Equal("prima", f.Controls("Note").Text)
         f.Controls("Note").Text = "dopo"
@@ -109,9 +118,11 @@ Public Class DataLayerTests
         rs.Update()
         Assert.Equal("dopo 3.5000 1", Database.Valore("select concat_ws(' ', Note, quantita, TIPOVENDITA) from storico where idnum=" & id))
 
+        Conn.Execute("update storico set flagelencooperazionivenditaincassato=null where idnum=" & id)
         rs.Open("select * from storico where idnum=" & id, Conn, 3, 3)
         Dim g As New Form
         g.Controls.Add(New TextBox With {.Name = "Note"})
+        g.Controls.Add(New RadioButton With {.Name = "flagelencooperazionivenditaincassato"})
         For Each campo As ADODB.Field In rs.Fields
             Visualizzacampi(campo, g)
         Next

@@ -53,6 +53,7 @@ Public Class HelperTests
         Assert.Equal("07", giust(7, "0", 2))
         Assert.Equal("   abc", GiustCentra("abc", 10))
         Assert.Equal("ab   ", GiustSX("ab", 5))
+        Assert.Equal({"15/12/2026  ", "  "}, {GiustSX(New Date(2026, 12, 15), 12), GiustCentra(DBNull.Value, 4)})
         Assert.Equal("1101", binario("0D", 16, 2))
         Assert.Equal({"a", "b"}, CampiCompresiTra("<<a>> e <<b>>", "<<", ">>").ToArray())
         Assert.Equal(" and (false or campo='a' or campo='b''c')", QueryOrMultiFiltro("campo", "a,b'c"))

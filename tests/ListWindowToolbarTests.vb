@@ -47,6 +47,19 @@ Public Class ListWindowToolbarTests
     End Sub
 
     <Fact>
+    Public Sub EmptyListAndZoomedListFitOnePage()
+        For Each prova In {(Elenco(0), "1"), (Elenco(60), "0,5")}
+            Dim f As FrmElenco = prova.Item1
+            Dim pagine As Integer = 0
+            f.zoomx.Text = prova.Item2 : f.zoomy.Text = prova.Item2
+            f.PrintDocument1.PrintController = New Printing.PreviewPrintController
+            AddHandler f.PrintDocument1.PrintPage, Sub(s, e) pagine += 1
+            f.PrintDocument1.Print()
+            Assert.Equal(1, pagine)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CopyTotalResetConfirmAndPdf()
         Dim f = Elenco(3)
         Dim desktop As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)

@@ -44,7 +44,7 @@ Public Class MachineTests
         Assert.True(PdfcreatorModifyOpzion(cartella, "stampa.pdf"))
         Assert.False(IO.File.Exists(file))
         Using chiave As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\\PDFCreator\\Program")
-            Assert.Equal({"1", cartella, "stampa.pdf", "vecchio"}, {chiave.GetValue("UseAutosave"), chiave.GetValue("AutosaveDirectory"), chiave.GetValue("AutosaveFilename"), chiave.GetValue("BartAutosaveFilename")})
+            Assert.Equal({"1", "1", cartella, "stampa.pdf", "vecchio"}, {chiave.GetValue("UseAutosave"), chiave.GetValue("UseAutosaveDirectory"), chiave.GetValue("AutosaveDirectory"), chiave.GetValue("AutosaveFilename"), chiave.GetValue("BartAutosaveFilename")})
         End Using
         Assert.False(PdfcreatorFileCreato(file))
         IO.File.WriteAllText(file, "%PDF")
@@ -52,6 +52,16 @@ Public Class MachineTests
         Using chiave As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\\PDFCreator\\Program")
             Assert.Equal({"0", "<DateTime>"}, {chiave.GetValue("UseAutosaveDirectory"), chiave.GetValue("AutosaveFilename")})
         End Using
+
+        ' A configuration that never had the autosave values still reports the finished file.
+        Using chiave As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\\PDFCreator\\Program", True)
+            For Each nome As String In chiave.GetValueNames()
+                chiave.DeleteValue(nome)
+            Next
+        End Using
+        Assert.True(PdfcreatorModifyOpzion(cartella, "stampa.pdf"))
+        IO.File.WriteAllText(file, "%PDF")
+        Assert.True(PdfcreatorFileCreato(file))
     End Sub
 
     <Fact>

@@ -39,10 +39,13 @@ Public Class MailTests
         File.WriteAllText(Path.Combine(Applicazione, "corpot.htm"), "<p>In allegato la lettera</p>")
         Conn.Execute("delete from protocollo") : Conn.Execute("delete from avvocati") : Conn.Execute("delete from avvocatiindirizzi") : Conn.Execute("delete from protocollooggetti")
         Conn.Execute("insert into avvocati (id, titolo, nominativo) values (1, 'Avv.', 'Rossi')")
-        Conn.Execute("insert into avvocatiindirizzi (idavvocato, tipo, indirizzo) values (1, 'pec', 'rossi@pec.it'), (1, 'pec', 'rossi2@pec.it'), (1, 'email', 'rossi@mail.it')")
+        Conn.Execute("insert into avvocati (id, titolo, nominativo) values (2, 'Avv.', 'Bianchi')")
+        Conn.Execute("insert into avvocatiindirizzi (idavvocato, tipo, indirizzo) values (1, 'pec', 'rossi@pec.it'), (1, 'pec', 'rossi2@pec.it'), (1, 'email', 'rossi@mail.it'), (2, 'pec', 'bianchi@')")
         Conn.Execute("insert into protocollooggetti (id, oggetto) values (1, 'Ricorso'), (2, 'Lettera')")
+        ' A send that fails (no. 60) leaves the rest of the batch going; no. 61 has no subject.
         Conn.Execute("insert into protocollo (id, idoggetto, idavvocato, data, progressivo, entrata, nomefile, email) values " &
-                     "(1, 1, 1, '2026-12-01', 57, 1, 'ricorso.pdf', ''), (2, 2, 0, '2026-12-02', 58, 0, 'lettera.pdf', 'cliente@example.it'), (3, 1, 1, '2026-12-03', 59, 1, 'manca.pdf', '')")
+                     "(1, 1, 1, '2026-12-01', 57, 1, 'ricorso.pdf', ''), (2, 2, 0, '2026-12-02', 58, 0, 'lettera.pdf', 'cliente@example.it'), (3, 1, 1, '2026-12-03', 59, 1, 'manca.pdf', ''), " &
+                     "(4, 1, 2, '2026-12-04', 60, 1, 'ricorso.pdf', ''), (5, 9, 1, '2026-12-05', 61, 1, 'ricorso.pdf', '')")
         Dim nome As String = Path.Combine(Path.GetTempPath(), "OUTLOOK")
         File.Copy("/bin/sleep", nome, True)
         Using outlook As Process = Process.Start(nome, "30")
@@ -54,14 +57,15 @@ Public Class MailTests
             End Try
         End Using
         Dim mail = Posta()
-        Assert.Equal(2, mail.Count)
+        Assert.Equal(3, mail.Count)
         Assert.Contains("To: rossi@pec.it, rossi2@pec.it", mail(0))
         Assert.Contains("Subject: Ricorso", mail(0))
         Assert.Contains("Gentile Avv. Rossi, prot. 57 del 01/12/2026", mail(0))
         Assert.Contains("%PDF ricorso", mail(0))
-        Assert.Contains("To: cliente@example.it", mail(1))
-        Assert.Contains("In allegato la lettera", mail(1))
-        Assert.Equal("1,1,0", Database.Valore("select group_concat(EmailInviata order by id) from protocollo"))
+        Assert.Contains("prot. 61 del 05/12/2026", mail(1))
+        Assert.Contains("To: cliente@example.it", mail(2))
+        Assert.Contains("In allegato la lettera", mail(2))
+        Assert.Equal("1,1,0,0,1", Database.Valore("select group_concat(EmailInviata order by id) from protocollo"))
     End Sub
 
     <Fact>

@@ -85,6 +85,18 @@ Public Class OfficeTests
             Assert.Equal({"Codice Descrizione", "A1 Vite", "A2 Dado", "A3 Rondella"}, letto.Tables(0).Rows.Select(Function(r) String.Join(" ", r.GetTableCells().Select(Function(c) c.GetText()))).ToArray())
         End Using
 
+        ' A table whose first row holds the tags grows to the grid's rows; a tag past the visible columns is left alone.
+        documento = New XWPFDocument
+        tabella = documento.CreateTable(1, 2)
+        tabella.GetRow(0).GetCell(0).SetText("<<righe_02>>") : tabella.GetRow(0).GetCell(1).SetText("<<righe_09>>")
+        Using f As FileStream = File.Create(modello)
+            documento.Write(f)
+        End Using
+        StampaWord(modello, Modulo(), Nothing, "", False, uscita, True, 1, False, True)
+        Using f As FileStream = File.OpenRead(uscita)
+            Assert.Equal({"Vite", "Dado", "Rondella"}, New XWPFDocument(f).Tables(0).Rows.Select(Function(r) r.GetCell(0).GetText()).ToArray())
+        End Using
+
         Dim messaggi As Integer = 0
         Dialoghi.Poi(("MessageBox", Sub(m)
                                         messaggi += 1

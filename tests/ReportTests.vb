@@ -28,7 +28,7 @@ Public Class ReportTests
         Dim righe = Griglia(Sub() VisualizzaDettaglioFattura(id))
         Assert.Equal(3, righe.Count)
         Assert.Equal("Vite", righe(0)(2))
-        Assert.Equal("20,00", righe(0)(9))
+        Assert.Equal("18,00", righe(0)(9))
         Assert.Equal("23,00", righe(2)(9))
     End Sub
 

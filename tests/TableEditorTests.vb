@@ -42,5 +42,16 @@ Public Class TableEditorTests
         Assert.Equal(New Date(2026, 3, 5), Database.Valore("select Datagiacenzainiziale from magazz where codice='J11-2'"))
         Assert.Equal("J11-1,J11-2,J11-4", Database.Valore("select group_concat(codice order by codice) from magazz where codice like 'J11%'"))
         Assert.True(anteprima >= 3)
+
+        ' A boolean column holding null shows as 0.
+        Conn.Execute("insert into fatturedati (nfattura_completo, fatturato) values ('J8', null)")
+        Dim fatture As New frmEditTabella With {.mytabella = "fatturedati", .myWhere = " and nfattura_completo='J8'"}
+        Dim fatturato As Object = Nothing
+        Dialoghi.Poi(("frmEditTabella", Sub(f)
+                                            fatturato = CType(Dialoghi.Campo(f, "griglia"), DataGridView)("fatturato", 0).Value
+                                            f.Close()
+                                        End Sub))
+        fatture.ShowDialog()
+        Assert.Equal(0, fatturato)
     End Sub
 End Class
