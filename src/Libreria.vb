@@ -374,7 +374,7 @@ Partial Module mylibreria
                         Dim PercorsoAllegato As String
                         PercorsoAllegato = Path.GetFullPath(Allegato)
                         ObjMessaggio.Attachments.Add(New System.Net.Mail.Attachment(PercorsoAllegato))
-                    Catch ex As InvalidExpressionException
+                    Catch ex As Exception
                         MsgBox(ex.Message & " - Problemi con il file allegato", MsgBoxStyle.Exclamation)
                         Return False
                     End Try
@@ -561,6 +561,8 @@ Public Class ProgressCell
         Dim format As New StringFormat
         format.Alignment = StringAlignment.Center
         g.DrawString(str, ArialBold, Brushes.Red, rectF1, format)
+        g.Dispose()
+        ArialBold.Dispose()
         Return p
     End Function
 

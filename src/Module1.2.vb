@@ -183,6 +183,9 @@ Partial Module Module1
                         ns.Read(bytes, 0, bytes.Length)
                         Comandoletto = System.Text.Encoding.ASCII.GetString(bytes)
                     End If
+                    If rsParamPc.Fields("Unicaconnessioneecr").Value = 0 Then
+                        tcpClient.Close()
+                    End If
                     ' An empty reply ends the whole send, so later commands in the list are never
                     ' written.
                     If Comandoletto = "" Then
@@ -524,6 +527,7 @@ Partial Module Module1
             ' Date.
             griglia.Rows.Item(r - 1).Cells("scadenza").Value = Format(scadenza, "d")
         Next
+        rs.Close()
 
 
     End Sub

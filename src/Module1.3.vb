@@ -71,7 +71,7 @@ Partial Module Module1
             End If
         Catch ex As Exception
             MsgBox(Nomefile & vbNewLine & ex.Message, MsgBoxStyle.Critical)
-            Return False
+            Return ""
         End Try
 
     End Function
@@ -183,7 +183,7 @@ Partial Module Module1
 
         Catch ex As Exception
             MsgBox(Nomefile & vbNewLine & ex.Message, MsgBoxStyle.Critical)
-            Return False
+            Return ""
         End Try
 
     End Function
@@ -238,6 +238,7 @@ Partial Module Module1
             FF.Lista.Item(1, mynR).Value = rec.Fields!descrizione.Value
             rec.MoveNext()
         End While
+        rec.Close()
 
         ' The dialog opens only when at least one row was loaded.
         If mynR > -1 Then
@@ -365,6 +366,7 @@ Partial Module Module1
             FF.Lista.Item("fornitore", mynR).Value = rec.Fields!ragione.Value
             rec.MoveNext()
         End While
+        rec.Close()
 
         If mynR > -1 Then
             FF.Lista.RowCount = mynR + 1

@@ -70,6 +70,7 @@ Partial Module Module1
         Next
         If N_Etichette_Width = 0 Or N_Etichette_Height = 0 Then
             MsgBox("Parametri etichetta errati", MsgBoxStyle.Exclamation)
+            FileClose(ff)
             Exit Sub
         End If
         Dim font_prezzo As Integer = 1
@@ -148,6 +149,7 @@ Partial Module Module1
                     ' The column is set to 0 because the next record increments it to 1.
                     IniziaColonnaStatica = 0
                     e.HasMorePages = True
+                    rs.Close()
                     Exit Sub
                 End If
             End If
@@ -246,6 +248,7 @@ Partial Module Module1
                     ' high.
                     Dim Rectangle12 As New RectangleF(xx + left_ia, yy + Top_ia, width_ia, (figuraetich.Size.Height * width_ia / figuraetich.Size.Width))
                     e.Graphics.DrawImage(figuraetich, Rectangle12)
+                    figuraetich.Dispose()
                 End If
             End If
 
@@ -364,6 +367,8 @@ Partial Module Module1
         s = "update ordinidett set " & s.Substring(1) & " where idpos=" & campiid
 
         Conn.Execute(s)
+        rs1.Close()
+        rs.Close()
         Return "Articolo inserito nell'ordine n. " & numerordine & " del fornitore " & Trim(ragionefor) & " - Quantità: " & Qta
     End Function
 

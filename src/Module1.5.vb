@@ -113,6 +113,7 @@ Partial Module Module1
             Exit Sub
         End If
         FRisultati.Text = "Documento n. " & Rst1!nfattura_completo & " del " & Format(Rst1!datadoc, "d")
+        Rst1.Close()
         With FRisultati.griglia
             FRisultati.griglia.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
             FRisultati.griglia.RowTemplate.DefaultCellStyle.WrapMode = DataGridViewTriState.True
@@ -200,6 +201,7 @@ Partial Module Module1
         Else
             Prz = 0
         End If
+        RST.Close()
         Return Prz
     End Function
     Public Sub Mastrino(codice As String, sottoconto As String, dalladata As String, alladata As String)

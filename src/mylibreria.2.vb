@@ -23,7 +23,8 @@ Partial Module mylibreria
     Public Function adessorovescio() As String
         ' Fields run from year to second and are zero-padded, so results sort in time order as
         ' text.
-        adessorovescio = Now.Year & "_" & giust(Now.Month, "0", 2) & "_" & giust(Now.Day, "0", 2) & "_" & giust(Now.Hour, "0", 2) & "_" & giust(Now.Minute, "0", 2) & "_" & giust(Now.Second, "0", 2)
+        Dim adesso As Date = Now
+        adessorovescio = adesso.Year & "_" & giust(adesso.Month, "0", 2) & "_" & giust(adesso.Day, "0", 2) & "_" & giust(adesso.Hour, "0", 2) & "_" & giust(adesso.Minute, "0", 2) & "_" & giust(adesso.Second, "0", 2)
 
     End Function
     Public Function zerotoVuoto(Testo) As String
@@ -453,6 +454,7 @@ SuccessivaL:
             Myritorno.Add(NullotoVuoto(Rs.Fields("Table_Name").Value))
             Rs.MoveNext()
         Loop
+        Rs.Close()
         Return Myritorno
     End Function
 End Module

@@ -168,6 +168,7 @@ Partial Module mylibreria
             mydialog.Lista.Item(0, i).Value = Rst.Fields(0).Value
             Rst.MoveNext()
         Loop
+        Rst.Close()
         If i > -1 Then mydialog.ShowDialog()
     End Sub
 
@@ -276,6 +277,7 @@ Partial Module mylibreria
         sqlx = "update " & A_Tabella & " set " & Mid(sql, 2) & " where " & NomeCampoChiaveA & " = " & CdblX(Achiave)
         AConn.Execute(sqlx)
         DaRec.Close()
+        ARec.Close()
 
     End Function
 

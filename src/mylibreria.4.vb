@@ -167,13 +167,13 @@ Partial Module mylibreria
     End Function
     Function StringaRandom(Optional ByVal n As Integer = 8) As String
         Dim chars As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789"
-        Dim random As New Random()
+        Static random As New Random()
 
         Dim sb As New StringBuilder
         Dim Lunghezza As Integer = Math.Max(n, 8)
         For i As Integer = 1 To Lunghezza
 
-            Dim k As Integer = random.Next(0, 35)
+            Dim k As Integer = random.Next(0, 36)
             sb.Append(chars.Substring(k, 1))
 
         Next
@@ -348,6 +348,7 @@ Partial Module mylibreria
         Dim Mylista As New List(Of KeyValuePair(Of String, String))
         For Each r As String In mytesto
             r = r.Trim
+            valore = ""
             Dapos = InStr(1, r, "<", CompareMethod.Binary)
             If Dapos > 0 Then
                 Apos = InStr(Dapos + 1, r, ">", CompareMethod.Binary)

@@ -35,11 +35,13 @@ Partial Module mylibreria
         If IsNothing(regKey) Then
             Exit Sub
         End If
+        regKey.Close()
         Dim oXl As Excel.Application = New Excel.Application
         Dim xlWb As Excel.Workbook
 
         If Path.GetExtension(mypath).ToUpper <> ".XLSX" Then
             MsgBox("File non compatibile", MsgBoxStyle.Exclamation)
+            oXl.Quit()
             Exit Sub
         End If
 

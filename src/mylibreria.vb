@@ -139,7 +139,7 @@ Public Partial Module mylibreria
             ' For 5 March 2024 this gives "050324", and GGMMAAAA gives "05032024".
             Return giust(CDate(mydata).Day, "0", 2) & giust(CDate(mydata).Month, "0", 2) & CDate(mydata).Year.ToString.Substring(2)
         Else
-            Return "00000000"
+            Return "000000"
         End If
     End Function
     Public Sub ResetColonne(griglia As DataGridView)
