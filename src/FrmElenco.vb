@@ -357,18 +357,18 @@ Public Class FrmElenco
             Dim AppRec As Boolean = False
 
             rec.Open("select * from fatturearticoli where idnum=" & CdblX(griglia.CurrentRow.Cells("idnum").Value), Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-            ' With no record for this idnum, a new one is created. Fields of ADO type 202 get
-            ' empty text, types up to 6 and type 131 get zero, and the autoincrement key is left
-            ' alone.
+            ' With no record for this idnum, a new one is created. adVarWChar fields get empty
+            ' text, types up to adCurrency and adNumeric get zero, and the autoincrement key is
+            ' left alone.
             If rec.BOF Then
                 AppRec = True
                 rec.AddNew()
                 For Each fld In rec.Fields
                     If Not fld.Properties("IsAutoIncrement").Value Then
-                        If fld.Type = 202 Then
+                        If fld.Type = DataTypeEnum.adVarWChar Then
                             fld.Value = ""
                         End If
-                        If fld.Type <= 6 Or fld.Type = 131 Then
+                        If fld.Type <= DataTypeEnum.adCurrency Or fld.Type = DataTypeEnum.adNumeric Then
                             fld.Value = 0
                         End If
 

@@ -20,7 +20,7 @@ Partial Module Module1
 
     Public Sub SendDataToEcr(ByVal ListaComandi As List(Of String))
         Dim rsParamPc As New Recordset
-        rsParamPc.Open("select * from parametriperpc where identificativopc=" & IdentificativoPc, Conn, 3, 3)
+        rsParamPc.Open("select * from parametriperpc where identificativopc=" & IdentificativoPc, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         ' The serial and ethernet flags are checked separately, so with both set the commands go
         ' out twice.
@@ -171,7 +171,7 @@ Partial Module Module1
 
                     ' Waits up to about 10 seconds for the first reply bytes. DoEvents keeps the
                     ' form responsive, so other UI events can run in the middle of a send.
-                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < (0 + 10)
+                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < 10
                         System.Windows.Forms.Application.DoEvents()
                     Loop
                     If tcpClient.Available > 0 Then
@@ -211,7 +211,7 @@ Partial Module Module1
 
                     diffTimeDateTime = Now
 
-                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < (0 + 10)
+                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < 10
                         System.Windows.Forms.Application.DoEvents()
                     Loop
                     If tcpClient.Available > 0 Then
@@ -449,7 +449,7 @@ Partial Module Module1
         griglia.Columns.Add("importo", "Importo")
         ' The grid is cleared before the lookup, so an unknown codpag leaves the three columns
         ' with no rows.
-        rs.Open("select * from Pagamento  where codice=" & codpag, Conn, 3, 3)
+        rs.Open("select * from Pagamento  where codice=" & codpag, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         griglia.Rows.Clear()
         If rs.BOF Then
             Exit Sub
@@ -537,7 +537,7 @@ Partial Module Module1
     ''' </summary>
     Public Function CercaCodiceIva(ByVal Codice As Integer) As Single
         Dim rs As New Recordset
-        rs.Open("select * from tab_iva where codice=" & Codice, Conn, 3, 3)
+        rs.Open("select * from tab_iva where codice=" & Codice, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.BOF Then
             CercaCodiceIva = 0
         Else

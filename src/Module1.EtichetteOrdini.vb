@@ -132,7 +132,7 @@ Partial Module Module1
         Dim rs As New ADODB.Recordset
         ' The query uses >= rather than >, so the record that overflowed the previous page is read
         ' again and printed first on the new page.
-        rs.Open("select * from etichettetemp1 where id>=" & Idetichetta & " order by id", Conn, 3, 3)
+        rs.Open("select * from etichettetemp1 where id>=" & Idetichetta & " order by id", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Dim kk As Object
         While Not rs.EOF
             ' The id is stored before the overflow check for the same reason: the record that did
@@ -277,12 +277,12 @@ Partial Module Module1
 
         Dim numerordine As Integer = 0
         Dim codpag As Integer = 0
-        rs.Open("select * from magazz where id=" & idarticolo, Conn, 3, 3)
+        rs.Open("select * from magazz where id=" & idarticolo, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' With per-supplier ordering, each supplier has a single pending order numbered with its
         ' negative code, for example -15 for supplier 15. Otherwise, or if the supplier is not
         ' found, number 0 and supplier 0 form one shared order.
         If Parametri("daordinarefornitoreunico").Value = 0 Then
-            rs1.Open("select * from clienti where codice=" & rs("CodFornitore").Value, Conn, 3, 3)
+            rs1.Open("select * from clienti where codice=" & rs("CodFornitore").Value, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If Not rs1.BOF Then
                 ragionefor = rs1("ragione").Value
                 codfor = rs("CodFornitore").Value
@@ -296,7 +296,7 @@ Partial Module Module1
         ' The default is 1, then the last tipomov=2 quantity. A positive gap to Scortamassima wins
         ' over both: 50 - 12 in stock gives 38. The demo licence always orders 1.
         Dim Qta As Integer = 1
-        rs1.Open("select * from storico where tipomov=2 and idarticolo=" & idarticolo & " order by data desc limit 1", Conn, 3, 3)
+        rs1.Open("select * from storico where tipomov=2 and idarticolo=" & idarticolo & " order by data desc limit 1", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Not rs1.BOF Then
             Qta = rs1("quantita").Value
         End If
@@ -310,7 +310,7 @@ Partial Module Module1
         Dim idordineT As Long = 0
 
         ' The pending order is reused if it exists and is created only on the first item.
-        rsO.Open("select * from ordini where TIPO=1 AND nUMERO=" & numerordine & " and codCLI=" & codfor, Conn, 3, 3)
+        rsO.Open("select * from ordini where TIPO=1 AND nUMERO=" & numerordine & " and codCLI=" & codfor, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Not rsO.BOF Then
             idordineT = rsO("id").Value
         Else
@@ -327,7 +327,7 @@ Partial Module Module1
             rsO.Update()
             rsO.Close()
             ' The new order's id is taken as the highest id in ordini.
-            rsO.Open("select * from ordini order by id desc LIMIT 1 ", Conn, 3, 3)
+            rsO.Open("select * from ordini order by id desc LIMIT 1 ", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             idordineT = rsO("id").Value
         End If
         Dim data As Object
@@ -339,7 +339,7 @@ Partial Module Module1
 
         ' This order's detail row with the same item code is overwritten, which resets its quantity.
         ' Otherwise the idpos comes from RecordVuotoMysql.
-        rs1.Open("select * from ordinidett where codice='" & Rp(rs("Codice").Value) & "' and IdOrdine=" & idordineT, Conn, 3, 3)
+        rs1.Open("select * from ordinidett where codice='" & Rp(rs("Codice").Value) & "' and IdOrdine=" & idordineT, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs1.BOF Then
             campiid = RecordVuotoMysql("ordinidett", Conn, "idpos", 0)
         Else

@@ -96,7 +96,7 @@ Partial Module Module1
                 NumeroRigheSaltate += 1
                 Continue For
             End If
-            Rs1.Open("select * from magazz where codice='" & mylibreria.Rp(sKey) & "'", Conn, 3, 3)
+            Rs1.Open("select * from magazz where codice='" & mylibreria.Rp(sKey) & "'", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If Not Rs1.BOF Then
                 NumeroRigheDaAggiornare += 1
                 IdArticolo = Rs1!id.Value
@@ -172,11 +172,11 @@ Partial Module Module1
                             ' inserted again.
                             DatiLetti = xlWSht.Cells(NumeroRecord, conta).value.ToString().Split(",")
                             For Each i In DatiLetti
-                                Rs2.Open("select * From magazztaglie where idarticolo=" & IdArticolo & " and taglia='" & mylibreria.Rp(i) & "'", Conn, 3, 3)
+                                Rs2.Open("select * From magazztaglie where idarticolo=" & IdArticolo & " and taglia='" & mylibreria.Rp(i) & "'", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                                 If Rs2.BOF Then
                                     'se è la prima riga anche come numero allora parto da 1
                                     'devo prendere l'ultimo numero delle righe della taglia perchè altrimenti devo forzare la creazione della chiave
-                                    Rs3.Open("select * From magazztaglie where idarticolo=" & IdArticolo & " order by riga desc", Conn, 3, 3)
+                                    Rs3.Open("select * From magazztaglie where idarticolo=" & IdArticolo & " order by riga desc", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                                     quale = 1
                                     If Not Rs3.BOF Then
                                         quale = Rs3!riga.Value + 1
@@ -223,7 +223,7 @@ Partial Module Module1
                 FrmElenco.griglia.Rows.Add()
                 ' Reading the record again gives the values after the update, shown next to the
                 ' saved "before" values.
-                Rs1.Open("Select * from magazz where id=" & lista(Y), Conn, 3, 3)
+                Rs1.Open("Select * from magazz where id=" & lista(Y), Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 FrmElenco.griglia.Item("id", Y).Value = lista(Y)
                 FrmElenco.griglia.Item("Codice", Y).Value = Rs1!codice.Value
                 FrmElenco.griglia.Item("Descrizione", Y).Value = Rs1!descrizione.Value
@@ -245,12 +245,12 @@ Partial Module Module1
     Private Function CreaQueryPerImportArticoli(ByVal xlWSht As Microsoft.Office.Interop.Excel.Worksheet, ByVal NumeroRecord As Integer, ByVal colonne As List(Of String)) As String
         Dim Rs As New ADODB.Recordset
         Dim q As String = ""
-        Rs.Open("select * from magazz limit 1", Conn, 3, 3)
+        Rs.Open("select * from magazz limit 1", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         For i As Integer = 1 To colonne.Count
             If colonne(i - 1) <> "" AndAlso EsisteCampo(Rs.Fields, colonne(i - 1)) Then
                 Dim valore As Object = xlWSht.Cells(NumeroRecord, i).value
                 Select Case Rs.Fields(colonne(i - 1)).Type
-                    Case 2 To 6, 11, 16, 20, 131
+                    Case DataTypeEnum.adSmallInt To DataTypeEnum.adCurrency, DataTypeEnum.adBoolean, DataTypeEnum.adTinyInt, DataTypeEnum.adBigInt, DataTypeEnum.adNumeric
                         q &= "," & colonne(i - 1) & "=" & RValuta(CdblX(valore))
                     Case Else
                         q &= "," & colonne(i - 1) & "='" & Rp(NullotoVuoto(valore)) & "'"

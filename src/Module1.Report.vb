@@ -25,7 +25,7 @@ Partial Module Module1
         End If
         S = S & " and storico.idarticolo= " & idarticolo
         S = S & " order by storico.data desc,storico.IDNUM DESC"
-        RST.Open(S, Conn, 3, 3)
+        RST.Open(S, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RST.BOF Then
             Exit Sub
         End If
@@ -108,7 +108,7 @@ Partial Module Module1
         Dim RST As ADODB.Recordset = New ADODB.Recordset, Rst1 As ADODB.Recordset = New ADODB.Recordset
         Dim FRisultati As New FrmElenco
         FRisultati.Flag = "DaDettaglioFattura"
-        Rst1.Open("select * from fatturedati where idnumber=" & idfattura, Conn, 3, 3)
+        Rst1.Open("select * from fatturedati where idnumber=" & idfattura, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Rst1.BOF Then
             Exit Sub
         End If
@@ -145,7 +145,7 @@ Partial Module Module1
 
         S = S & " where fatturedati.idnumber=" & idfattura
         S = S & " order by fatturearticoli.idnum"
-        RST.Open(S, Conn, 3, 3)
+        RST.Open(S, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         FRisultati.IdFattura = idfattura
         Dim iriga As Integer
         iriga = -1
@@ -195,7 +195,7 @@ Partial Module Module1
     Public Function PrezzoTotaleScontato(MyTabella As String, idd As Long) As Decimal
         Dim Prz As Decimal
         Dim RST As ADODB.Recordset = New ADODB.Recordset
-        RST.Open("Select * from " & MyTabella & " where idpos=" & idd, Conn, 3, 3)
+        RST.Open("Select * from " & MyTabella & " where idpos=" & idd, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Not RST.BOF Then
             Prz = Arrot(Nulloto0(RST!Quantità) * Nulloto0(RST!prezzo_unitario) * (1 - Nulloto0(RST!sconto1) / 100) * (1 - Nulloto0(RST!sconto2) / 100), NDecL, 0)
         Else
@@ -250,7 +250,7 @@ Partial Module Module1
                     S = S & " and colore='" & Colore & "'"
                 End If
 
-                RSTx.Open(S, Conn, 3, 3)
+                RSTx.Open(S, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 Dim totsaldo As Decimal
                 totsaldo = Nulloto0(RSTx!timp)
                 .Item(2, A).Value = "Saldo precedente"
@@ -293,7 +293,7 @@ Partial Module Module1
                 S = S & " and dataregistrazione<=str_to_date('" & alladata & "','%d/%m/%Y') "
             End If
             S = S & " order by dataregistrazione,contregistrazioni.id"
-            RST.Open(S, Conn, 3, 3)
+            RST.Open(S, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             Do Until RST.EOF
                 A = A + 1
                 .Rows.Add()
@@ -329,7 +329,7 @@ Partial Module Module1
                     S = S & " and Contregistrazionidett.sottoconto=" & Val(sottoconto)
                 End If
 
-                RSTy.Open(S, Conn, 3, 3)
+                RSTy.Open(S, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
                 Do Until RSTy.EOF
                     A = A + 1
@@ -343,7 +343,7 @@ Partial Module Module1
                     End If
                     .Item(5, A).Value = NullotoVuoto(RSTy!Descrizione)
 
-                    RSTcli.Open("select * from clienti where codice=" & Nulloto0(RSTy!ContregistrazionidettSottoconto), Conn, 3, 3)
+                    RSTcli.Open("select * from clienti where codice=" & Nulloto0(RSTy!ContregistrazionidettSottoconto), Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If Not RSTcli.BOF Then
                         .Item(5, A).Value = RSTcli!ragione
                     End If

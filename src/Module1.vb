@@ -48,9 +48,9 @@ Public Partial Module Module1
         ' Picks unsent documents that have a lawyer and a file name; the left join leaves dd, the
         ' subject, null when no object is linked.
         mq = "Select protocollo.*,protocollooggetti.oggetto as dd from protocollo left join protocollooggetti on protocollooggetti.id=protocollo.idoggetto where not EmailInviata and idavvocato<>0 and nomefile<>''"
-        ' Static cursor with optimistic locking (3, 3), so that the EmailInviata flag can be
+        ' Static cursor with optimistic locking, so that the EmailInviata flag can be
         ' written back through RS.Update.
-        RS.Open(mq, Conn, 3, 3)
+        RS.Open(mq, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         cm = ""
         Do While Not RS.EOF
             Dim application As New Microsoft.Office.Interop.Outlook.Application
@@ -61,12 +61,12 @@ Public Partial Module Module1
             cm = ""
             nf = percorso & "\" & RS.Fields("nomefile").Value
             If File.Exists(nf) Then
-                RS1.Open("Select * from avvocati where id=" & CLng(RS.Fields("idavvocato").Value), Conn, 3, 3)
+                RS1.Open("Select * from avvocati where id=" & CLng(RS.Fields("idavvocato").Value), Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' With no row for the lawyer id, the document is skipped and no message is added
                 ' to STRErr.
                 If Not RS1.BOF Then
                     ' Certified (PEC) addresses are tried first; entries without "@" are ignored.
-                    RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('PEC')", Conn, 3, 3)
+                    RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('PEC')", Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     Do While Not RSpath.EOF
                         If InStr(RSpath.Fields("indirizzo").Value, "@") > 0 Then
                             cm = cm & RSpath.Fields("indirizzo").Value & ";"
@@ -78,7 +78,7 @@ Public Partial Module Module1
                     ' found.
                     If cm = "" Then
                         'PROVO CON LA MAIL
-                        RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('EMAIL')", Conn, 3, 3)
+                        RSpath.Open("Select * from avvocatiindirizzi where idavvocato=" & CLng(RS.Fields("idavvocato").Value) & " and ucase(tipo) in ('EMAIL')", Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         Do While Not RSpath.EOF
                             If InStr(RSpath.Fields("indirizzo").Value, "@") > 0 Then
                                 cm = cm & RSpath.Fields("indirizzo").Value & ";"
@@ -164,7 +164,7 @@ Public Partial Module Module1
         ' Second pass: outgoing documents with no lawyer, sent to the address stored on the
         ' record, which must contain "@".
         mq = "Select protocollo.*,protocollooggetti.oggetto as dd from protocollo left join protocollooggetti on protocollooggetti.id=protocollo.idoggetto where not entrata and not EmailInviata and idavvocato=0 and email like '%@%' and nomefile<>''"
-        RS.Open(mq, Conn, 3, 3)
+        RS.Open(mq, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         cm = ""
         Do While Not RS.EOF

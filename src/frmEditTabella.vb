@@ -10,7 +10,7 @@ Public Class frmEditTabella
     End Sub
 
     Private Sub frmtaglie_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        If MyConn.State = 0 Then MyConn = Conn
+        If MyConn.State = ObjectStateEnum.adStateClosed Then MyConn = Conn
         If IsNothing(MyConn) Then MyConn = Conn
         Me.Text = "Edit tabella (" & mytabella & ")"
         RiempiGriglia()
@@ -87,13 +87,13 @@ Public Class frmEditTabella
         End If
         Dim c As ADODB.Field
         c = t_rs.Fields(griglia.Columns(e.ColumnIndex).HeaderText)
-        If c.Type = 133 Or c.Type = 135 Then
+        If c.Type = ADODB.DataTypeEnum.adDBDate Or c.Type = ADODB.DataTypeEnum.adDBTimeStamp Then
             If IsDate(griglia.CurrentCell.Value) Then
                 MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "=" & str_to_date(griglia.CurrentCell.Value) & " where id=" & idrecord)
             Else
                 MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "=null where id=" & idrecord)
             End If
-        ElseIf c.Type = 131 Or c.Type = ADODB.DataTypeEnum.adBoolean Or c.Type = ADODB.DataTypeEnum.adCurrency Or c.Type = ADODB.DataTypeEnum.adDouble Or c.Type = ADODB.DataTypeEnum.adSingle Or c.Type = ADODB.DataTypeEnum.adInteger Or c.Type = ADODB.DataTypeEnum.adSmallInt Then
+        ElseIf c.Type = ADODB.DataTypeEnum.adNumeric Or c.Type = ADODB.DataTypeEnum.adBoolean Or c.Type = ADODB.DataTypeEnum.adCurrency Or c.Type = ADODB.DataTypeEnum.adDouble Or c.Type = ADODB.DataTypeEnum.adSingle Or c.Type = ADODB.DataTypeEnum.adInteger Or c.Type = ADODB.DataTypeEnum.adSmallInt Then
             MyConn.Execute("update " & mytabella & " set " & griglia.Columns(e.ColumnIndex).HeaderText & "=" & RValuta(CdblX(griglia.CurrentCell.Value)) & " where id=" & idrecord)
         Else
             Dim cmd As New ADODB.Command

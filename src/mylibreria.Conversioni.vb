@@ -374,7 +374,7 @@ SuccessivaL:
             Next
             If intValore = 0 Then Exit Sub
             Rs = New ADODB.Recordset
-            Rs.Open("select * from larghezzacolonne where codice=" & intValore, Conn, 3, 3)
+            Rs.Open("select * from larghezzacolonne where codice=" & intValore, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not Rs.BOF Then
                 Vettore = Split(Rs.Fields("descrizione").Value, "|")
                 For i = 0 To UBound(Vettore)
@@ -412,7 +412,7 @@ SuccessivaL:
         Next
         Myid = 0
         Rs = New ADODB.Recordset
-        Rs.Open("select * from larghezzacolonne where codice=" & Codice, Conn, 3, 3)
+        Rs.Open("select * from larghezzacolonne where codice=" & Codice, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.BOF Then
             ' When no row has this codice, the id comes from RecordVuotoMysql, and the update
             ' below writes to that id.
@@ -447,7 +447,7 @@ SuccessivaL:
         Dim strCommand As String = "SELECT * FROM INFORMATION_SCHEMA.TABLES where table_schema='" & Rp(myschema) & "'"
 
 
-        Rs.Open(strCommand, Myconn, 3, 3)
+        Rs.Open(strCommand, Myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim Myritorno As New List(Of String)
         Myritorno.Clear()
         Do While Not Rs.EOF

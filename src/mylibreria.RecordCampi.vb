@@ -9,7 +9,7 @@ Partial Module mylibreria
         Dim mylista As New List(Of String)
         Dim Filia As New ADODB.Recordset
 
-        Filia.Open("select * from " & mytabella & " limit 1", Myconn, 3, 3)
+        Filia.Open("select * from " & mytabella & " limit 1", Myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         For Each mycampo As ADODB.Field In Filia.Fields
             mylista.Add(mycampo.Name)
         Next
@@ -142,7 +142,7 @@ Partial Module mylibreria
         Dim libero As String = DirectCast(sender, TextBox).Text
         If FiltroIniziale = False Then libero = ""
         If TotalQuery <> "" Then
-            Rst.Open(TotalQuery, Conn, 3, 3)
+            Rst.Open(TotalQuery, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Else
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = Conn
@@ -218,8 +218,8 @@ Partial Module mylibreria
 
         For Each myfield As ADODB.Field In A_recordset.Fields
             If Not myfield.Properties("IsAutoIncrement").Value Then
-                If myfield.Type = 202 Or myfield.Type = 203 Then myfield.Value = ""
-                If myfield.Type <= 6 Or myfield.Type = 131 Then myfield.Value = 0
+                If myfield.Type = ADODB.DataTypeEnum.adVarWChar Or myfield.Type = ADODB.DataTypeEnum.adLongVarWChar Then myfield.Value = ""
+                If myfield.Type <= ADODB.DataTypeEnum.adCurrency Or myfield.Type = ADODB.DataTypeEnum.adNumeric Then myfield.Value = 0
                 If EsisteCampo(Da_Recordset.Fields, myfield.Name) Then myfield.Value = Da_Recordset.Fields(myfield.Name).Value
             End If
 
@@ -239,8 +239,8 @@ Partial Module mylibreria
 
         If IsNothing(AConn) Then AConn = Myconn
 
-        DaRec.Open("Select   * from " & Da_Tabella & " where " & NomeCampoChiaveDa & "=" & Dachiave & " ", Myconn, 3, 3) 'Estrae il record da copiare
-        ARec.Open("Select   * from " & A_Tabella & " where 1=0", AConn, 3, 3)
+        DaRec.Open("Select   * from " & Da_Tabella & " where " & NomeCampoChiaveDa & "=" & Dachiave & " ", Myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic) 'Estrae il record da copiare
+        ARec.Open("Select   * from " & A_Tabella & " where 1=0", AConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sql = ""
         For Each mycampo As ADODB.Field In DaRec.Fields
             Dim nomecampo As String
@@ -256,13 +256,13 @@ Partial Module mylibreria
 
             If Not mycampo.Properties("IsAutoIncrement").Value Then
                 If EsisteCampo(ARec.Fields, mycampo.Name) Then
-                    If (mycampo.Type = 7 Or mycampo.Type = 133 Or mycampo.Type = 135) Then
+                    If (mycampo.Type = ADODB.DataTypeEnum.adDate Or mycampo.Type = ADODB.DataTypeEnum.adDBDate Or mycampo.Type = ADODB.DataTypeEnum.adDBTimeStamp) Then
                         If IsDate(DaRec.Fields(mycampo.Name).Value) Then sql &= "," & caratt & mycampo.name & caratt2 & "='" & DataToMySql(DaRec.Fields(mycampo.Name).Value) & "'" Else sql &= "," & caratt & mycampo.name & caratt2 & "=null"
                     Else
-                        If mycampo.Type = 128 Or mycampo.Type = 131 Or mycampo.Type = 6 Or mycampo.Type = 5 Or mycampo.Type = 4 Or mycampo.Type = 3 Or mycampo.Type = 2 Then
+                        If mycampo.Type = ADODB.DataTypeEnum.adBinary Or mycampo.Type = ADODB.DataTypeEnum.adNumeric Or mycampo.Type = ADODB.DataTypeEnum.adCurrency Or mycampo.Type = ADODB.DataTypeEnum.adDouble Or mycampo.Type = ADODB.DataTypeEnum.adSingle Or mycampo.Type = ADODB.DataTypeEnum.adInteger Or mycampo.Type = ADODB.DataTypeEnum.adSmallInt Then
                             sql &= "," & caratt & mycampo.name & caratt2 & "=" & RValuta(CdblX(DaRec.Fields(mycampo.Name).Value.ToString))
 
-                        ElseIf mycampo.Type = 16 Or mycampo.Type = 11 Then
+                        ElseIf mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adBoolean Then
 
                             sql &= "," & caratt & mycampo.name & caratt2 & "=" & If(IsDBNull(DaRec.Fields(mycampo.Name).Value), "null", DaRec.Fields(mycampo.Name).Value)
                         Else
@@ -421,13 +421,13 @@ Partial Module mylibreria
         If myconn.State = ADODB.ObjectStateEnum.adStateClosed Then myconn = Conn
 
         If IsNothing(myconn) OrElse myconn.State = ADODB.ObjectStateEnum.adStateClosed Then
-            Rst.Open("Select * from " & mytabella & " limit 1", Conn, 3, 3)
+            Rst.Open("Select * from " & mytabella & " limit 1", Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             For Each mycampo As ADODB.Field In Rst.Fields
                 If mycampo.Name.ToUpper = Campo.ToUpper Then Return True
             Next
             Return False
         Else
-            Rst.Open("Select * from " & mytabella & " limit 1", myconn, 3, 3)
+            Rst.Open("Select * from " & mytabella & " limit 1", myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             For Each mycampo As ADODB.Field In Rst.Fields
                 If mycampo.Name.ToUpper = Campo.ToUpper Then Return True
             Next
@@ -497,15 +497,15 @@ Partial Module mylibreria
                 ElseIf Not mycampo.Properties("IsAutoIncrement").Value And mycontrolli.Controls.Contains(mynomecampo) Then
 
                     Mycontrollo = mycontrolli.Controls(mynomecampo)
-                    If mycampo.Type = 7 Or mycampo.Type = 133 Or mycampo.Type = 135 Then
+                    If mycampo.Type = ADODB.DataTypeEnum.adDate Or mycampo.Type = ADODB.DataTypeEnum.adDBDate Or mycampo.Type = ADODB.DataTypeEnum.adDBTimeStamp Then
                         If IsDate(pdata(Mycontrollo.Text)) Then
                             mycampo.Value = pdata(Mycontrollo.Text)
                         Else
                             mycampo.Value = DBNull.Value
                         End If
-                    ElseIf mycampo.Type = 131 Or mycampo.Type = 6 Or mycampo.Type = 5 Or mycampo.Type = 4 Or mycampo.Type = 3 Or mycampo.Type = 2 Then
+                    ElseIf mycampo.Type = ADODB.DataTypeEnum.adNumeric Or mycampo.Type = ADODB.DataTypeEnum.adCurrency Or mycampo.Type = ADODB.DataTypeEnum.adDouble Or mycampo.Type = ADODB.DataTypeEnum.adSingle Or mycampo.Type = ADODB.DataTypeEnum.adInteger Or mycampo.Type = ADODB.DataTypeEnum.adSmallInt Then
                         mycampo.Value = CdblX(Mycontrollo.Text)
-                    ElseIf mycampo.Type = 16 Or mycampo.Type = 16 Or mycampo.Type = 11 Then
+                    ElseIf mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adBoolean Then
                         If TypeOf Mycontrollo Is RadioButton Then
                             Dim xx As RadioButton = Mycontrollo
                             mycampo.Value = xx.Checked
