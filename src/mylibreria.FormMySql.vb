@@ -216,7 +216,7 @@ Partial Module mylibreria
 
                             Campi &= "," & fld.Name & "=0"
                         Else
-                            If fld.Type = ADODB.DataTypeEnum.adTinyInt Or fld.Type = ADODB.DataTypeEnum.adTinyInt Or fld.Type = ADODB.DataTypeEnum.adBoolean Then
+                            If fld.Type = ADODB.DataTypeEnum.adTinyInt Or fld.Type = ADODB.DataTypeEnum.adBoolean Then
                                 Campi &= "," & fld.Name & "=false"
                             Else
                                 Campi &= "," & fld.Name & "=''"

@@ -505,7 +505,7 @@ Partial Module mylibreria
                         End If
                     ElseIf mycampo.Type = ADODB.DataTypeEnum.adNumeric Or mycampo.Type = ADODB.DataTypeEnum.adCurrency Or mycampo.Type = ADODB.DataTypeEnum.adDouble Or mycampo.Type = ADODB.DataTypeEnum.adSingle Or mycampo.Type = ADODB.DataTypeEnum.adInteger Or mycampo.Type = ADODB.DataTypeEnum.adSmallInt Then
                         mycampo.Value = CdblX(Mycontrollo.Text)
-                    ElseIf mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adBoolean Then
+                    ElseIf mycampo.Type = ADODB.DataTypeEnum.adTinyInt Or mycampo.Type = ADODB.DataTypeEnum.adBoolean Then
                         If TypeOf Mycontrollo Is RadioButton Then
                             Dim xx As RadioButton = Mycontrollo
                             mycampo.Value = xx.Checked

@@ -113,7 +113,7 @@ Public Partial Module mylibreria
             If Not campo.Properties("IsAutoIncrement").Value Then
                 If campo.Type = DataTypeEnum.adNumeric Or campo.Type = DataTypeEnum.adCurrency Or campo.Type = DataTypeEnum.adDouble Or campo.Type = DataTypeEnum.adSingle Or campo.Type = DataTypeEnum.adInteger Or campo.Type = DataTypeEnum.adSmallInt Then
                     Conn.Execute("update  `" & NomeSchemaMySql & "`.`" & nometabella & "` set `" & campo.Name & "`=0 where `" & campo.Name & "`  is null")
-                ElseIf campo.Type = DataTypeEnum.adTinyInt Or campo.Type = DataTypeEnum.adTinyInt Or campo.Type = DataTypeEnum.adBoolean Then
+                ElseIf campo.Type = DataTypeEnum.adTinyInt Or campo.Type = DataTypeEnum.adBoolean Then
                     Conn.Execute("update  `" & NomeSchemaMySql & "`.`" & nometabella & "` set `" & campo.Name & "`=false where `" & campo.Name & "`  is null")
                 ElseIf campo.Type = DataTypeEnum.adDBTimeStamp Or campo.Type = DataTypeEnum.adDBDate Then
                 Else
