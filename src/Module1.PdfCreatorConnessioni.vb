@@ -249,8 +249,8 @@ Partial Module Module1
 
                             ' Header texts go on the address row, one column per grid column,
                             ' starting at the address column.
-                            For j = 0 To CType(myform.Controls(cellamemoria), DataGridView).ColumnCount - 1
-                                mysheet.Cells(colonna, riga + j).value = CType(myform.Controls(cellamemoria), DataGridView).Columns(j).HeaderText
+                            For j = 0 To myGrid.ColumnCount - 1
+                                mysheet.Cells(colonna, riga + j).value = myGrid.Columns(j).HeaderText
                             Next
 
                             Dim k As Integer = -1
@@ -263,10 +263,10 @@ Partial Module Module1
                             mysheet.Rows(colonna + 2).Resize(q).insert
 
 
-                            For kk As Integer = 0 To CType(myform.Controls(cellamemoria), DataGridView).RowCount - 1
+                            For kk As Integer = 0 To myGrid.RowCount - 1
                                 k += 1
-                                For w As Integer = 0 To CType(myform.Controls(cellamemoria), DataGridView).ColumnCount - 1
-                                    mysheet.Cells(colonna + k + 1, riga + w).value() = CType(myform.Controls(cellamemoria), DataGridView).Rows(kk).Cells(w).Value
+                                For w As Integer = 0 To myGrid.ColumnCount - 1
+                                    mysheet.Cells(colonna + k + 1, riga + w).value() = myGrid.Rows(kk).Cells(w).Value
                                 Next
                             Next
                         End If
@@ -364,16 +364,16 @@ Partial Module Module1
 
         ' An empty port setting sends nothing. Errors from opening or writing are shown, and the
         ' recordset is still closed afterwards.
-        If ((CType(myrec.Fields("CommXonXoffPorta").Value, Object)).ToString.Trim <> "") Then
+        If myrec.Fields("CommXonXoffPorta").Value.ToString.Trim <> "" Then
             Dim porta As String
-            porta = (CType(myrec.Fields("CommXonXoffPorta").Value, Object)).ToString.Trim
+            porta = myrec.Fields("CommXonXoffPorta").Value.ToString.Trim
             porta = PortaCommValida(porta)
 
             Try
                 Posta.PortName = porta
                 ' The speed field holds "baud,parity,databits,threshold", for example
                 ' "9600,N,8,1". Parity other than N or E leaves the port's default.
-                vel = Split((CType(myrec.Fields("CommXonXoffVelocità").Value, Object)).ToString.Trim, ",")
+                vel = Split(myrec.Fields("CommXonXoffVelocità").Value.ToString.Trim, ",")
                 Posta.BaudRate = vel(0)
                 Select Case vel(1)
 

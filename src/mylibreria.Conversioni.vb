@@ -213,7 +213,7 @@ Partial Module mylibreria
     Public Function Rp(testo As String) As String
         If Not IsNothing(testo) Then
             ' Doubles single quotes and backslashes for use inside MySQL string literals.
-            Return testo.ToString.Replace("'", "''").Replace("\", "\\")
+            Return testo.Replace("'", "''").Replace("\", "\\")
         Else
             Return ""
         End If

@@ -102,7 +102,7 @@ Partial Module mylibreria
                         Dim griglia As Boolean = False
                         Dim tbl As DataGridView = mytabella.Controls(nomecampo)
 
-                        For I As Integer = 0 To CType(mytabella.Controls(nomecampo), DataGridView).ColumnCount - 1
+                        For I As Integer = 0 To tbl.ColumnCount - 1
 
                             Dim txtgriglia As String = "<<" & nomecampo.ToLower & "_" & giust(I, "0", 2) & ">>"
                             Dim celladatabella As Excel.Range = foglioexcel.Cells.Find(txtgriglia)

@@ -103,7 +103,7 @@ Partial Module mylibreria
                     If fld.Type = ADODB.DataTypeEnum.adDBDate Or fld.Type = ADODB.DataTypeEnum.adDBTimeStamp Then
                         If IsDate(pdata(SCampo.Text)) Then
                             CampiAggiornare &= "," & fld.Name & "=?"
-                            AggiungiParametroTesto(comando, CStr(DataToMySql(pdata(SCampo.Text))))
+                            AggiungiParametroTesto(comando, DataToMySql(pdata(SCampo.Text)))
                         Else
                             CampiAggiornare &= "," & fld.Name & "=null"
                         End If
@@ -119,9 +119,8 @@ Partial Module mylibreria
                             End If
                         Else
                             If fld.Type = ADODB.DataTypeEnum.adNumeric Or fld.Type = ADODB.DataTypeEnum.adCurrency Or fld.Type = ADODB.DataTypeEnum.adDouble Or fld.Type = ADODB.DataTypeEnum.adSingle Or fld.Type = ADODB.DataTypeEnum.adInteger Or fld.Type = ADODB.DataTypeEnum.adSmallInt Then
-                                Dim Rstring = RValuta(CdblX(SCampo.Text))
                                 CampiAggiornare &= "," & fld.Name & "=?"
-                                AggiungiParametroTesto(comando, CStr(Rstring))
+                                AggiungiParametroTesto(comando, RValuta(CdblX(SCampo.Text)))
                             Else
                                 CampiAggiornare &= "," & Aperento & fld.Name & Achiudo & "=?"
                                 AggiungiParametroTesto(comando, SCampo.Text)
@@ -183,7 +182,7 @@ Partial Module mylibreria
     End Function
     Function RValuta(testo) As String
         If Not IsNothing(testo) Then
-            Return testo.ToString.Replace(",", ".").ToString.replace("'","''")
+            Return testo.ToString.Replace(",", ".").Replace("'", "''")
         Else
             Return 0
         End If

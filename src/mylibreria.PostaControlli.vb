@@ -132,10 +132,10 @@ Partial Module mylibreria
                 ' Each grid column becomes one placeholder: the lowercased grid name, "_", then
                 ' the column index formatted by giust. The value is every row's cell in that
                 ' column, each followed by CR LF.
-                For I = 0 To CType(ctl, DataGridView).ColumnCount - 1
+                For I = 0 To Griglia.ColumnCount - 1
                     Valori.Add("")
-                    For J = 0 To CType(ctl, DataGridView).RowCount - 1
-                        Valori(I) &= CType(ctl, DataGridView).Rows(J).Cells(I).Value & vbCrLf
+                    For J = 0 To Griglia.RowCount - 1
+                        Valori(I) &= Griglia.Rows(J).Cells(I).Value & vbCrLf
                     Next
                     Messaggio = Messaggio.Replace("<<" & ctl.Name.ToLower & "_" & giust(I, "0", 2) & ">>", Valori(I))
                 Next
@@ -335,10 +335,10 @@ Partial Module mylibreria
                 'se presente una griglia da aggiungere alle mail
                 'tanti record quanti sono campitrovati
                 Griglia = ctl
-                For I = 0 To CType(ctl, DataGridView).ColumnCount - 1
+                For I = 0 To Griglia.ColumnCount - 1
                     Valori.Add("")
-                    For J = 0 To CType(ctl, DataGridView).RowCount - 1
-                        Valori(I) &= CType(ctl, DataGridView).Rows(J).Cells(I).Value & vbCrLf
+                    For J = 0 To Griglia.RowCount - 1
+                        Valori(I) &= Griglia.Rows(J).Cells(I).Value & vbCrLf
                     Next
                     Messaggio = Messaggio.Replace("<<" & ctl.Name.ToLower & "_" & giust(I, "0", 2) & ">>", Valori(I))
                 Next
