@@ -45,7 +45,6 @@ Public Class FrmElenco
         Dim rowHeight As Short = CShort(formato.Height + 3)
         Dim myHeight As Short = 0
         myHeight = CShort(topMargin)
-        Dim hodisegnatointestazione As New Point(0, 0)
         Dim myIntestazione As String = ""
         Dim xPos As Short = CShort(leftMargin)
         Dim rect As New RectangleF
@@ -254,7 +253,6 @@ Public Class FrmElenco
             Dim frmDettaglio As New FrmElenco
             Dim szSql As String
             Dim intRow As Integer
-            Dim tempo As Single
 
             With frmDettaglio.griglia
                 ' The new form's grid is rebuilt from scratch, and the column names given here are
@@ -288,7 +286,6 @@ Public Class FrmElenco
             ' it.
             frmDettaglio.IdFattura = griglia.CurrentRow.Cells("idnumber").Value
             intRow = -1
-            tempo = 0
             With rec2
                 Do Until .EOF
                     intRow += 1
@@ -486,9 +483,6 @@ Public Class FrmElenco
     End Sub
 
     Private Sub CopiaToolStripButton_Click(sender As Object, e As EventArgs) Handles CopiaToolStripButton.Click
-        Dim tot As Decimal = 0
-        Dim array As String = ""
-
         Me.Cursor = Cursors.WaitCursor
 
 

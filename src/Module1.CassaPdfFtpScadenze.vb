@@ -31,10 +31,6 @@ Partial Module Module1
             End If
 
             Dim par() As String
-            Dim comandoletto As String
-            comandoletto = ""
-            Dim responso As String
-            responso = ""
             Try
                 mscomm1.PortName = PortaCommValida(rsParamPc.Fields("CommXonXoffPorta").Value.ToString.Trim)
                 ' The field is "baud,parity,databits,threshold", for example "9600,N,8,1". Fewer
@@ -161,10 +157,8 @@ Partial Module Module1
                     End If
 
                     Dim Comandoletto As String
-                    Dim ComandoLettoDiagnostica As String
 
                     Comandoletto = ""
-                    ComandoLettoDiagnostica = ""
 
 
                     diffTimeDateTime = Now
@@ -203,10 +197,8 @@ Partial Module Module1
                         tcpClient = New System.Net.Sockets.TcpClient(rsParamPc.Fields("ipaddressecr").Value, rsParamPc.Fields("portaecr").Value)
                     End If
                     Dim ComandoLettoDiagnostica As String
-                    Dim ComandoLettoDiagnostica3 As String
 
                     ComandoLettoDiagnostica = ""
-                    ComandoLettoDiagnostica3 = ""
 
 
                     diffTimeDateTime = Now
@@ -255,7 +247,6 @@ Partial Module Module1
                             ' code stops the list silently.
                             If Val(Mid(ComandoLettoDiagnostica, InStr(ComandoLettoDiagnostica, "ERR") + 3, 2)) = 16 Or Val(Mid(ComandoLettoDiagnostica, InStr(ComandoLettoDiagnostica, "ERR") + 3, 2)) = 64 Then
                                 If MsgBox("Controllare la carta nella cassa o chiudere il coperchio!", vbExclamation) = vbOK Then
-                                    ComandoLettoDiagnostica3 = "FINECARTA"
                                     Exit Sub
                                 End If
                             Else
@@ -266,10 +257,8 @@ Partial Module Module1
                         ' A reply ending in byte 21 also stops the list, and the remaining
                         ' commands are not sent.
                         If Right(ComandoLettoDiagnostica, 1) = Chr(21) Then
-                            ComandoLettoDiagnostica3 = "INVIAREANCORA"
                             Exit Sub
                         End If
-                        ComandoLettoDiagnostica3 = ComandoLettoDiagnostica
                     End If
 
                 End If
@@ -388,11 +377,6 @@ Partial Module Module1
     ''' here.
     ''' </summary>
     Public Function ftpInviofile(ByVal sourcefile As String, ByVal destinazione As String, Optional progressbar1 As ProgressBar = Nothing) As Boolean
-        Dim regexp As String
-        Dim regexp1 As String
-        regexp = ""
-        regexp1 = ""
-
         Dim cli = New RalmeRo.Utilities.FTP.FTPclient()
         cli.Username = nomeutenteftp
         cli.Hostname = indirizzoftp
@@ -407,11 +391,6 @@ Partial Module Module1
         Return True
     End Function
     Public Function PDAftpInviofile(ByVal sourcefile As String, ByVal destinazione As String, Optional progressbar1 As ProgressBar = Nothing) As Boolean
-        Dim regexp As String
-        Dim regexp1 As String
-        regexp = ""
-        regexp1 = ""
-
         Dim cli = New RalmeRo.Utilities.FTP.FTPclient()
         cli.Username = nomeutenteftp
         cli.Hostname = indirizzoftp

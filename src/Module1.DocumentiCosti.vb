@@ -90,18 +90,12 @@ Public NDec As Decimal
     Dim impostatot As Single
     Dim PrezzoTotale As Single
     Dim TotaleDoc As Single
-    Dim Numeroriga As Integer
     Dim netto As Single
-    Dim imp As ADODB.Recordset
     Dim ARTICOLI As ADODB.Recordset
-    Dim parametro As ADODB.Recordset
     Dim prz As Double
-    imp = New ADODB.Recordset
     ARTICOLI = New ADODB.Recordset
-    parametro = New ADODB.Recordset
     ARTICOLI.Open("select * from fatturearticoli where numrecdati=" & idnumber, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
-    Numeroriga = 0
     Dim i As Integer
     Dim elencoiva(10) As Single
 
@@ -198,12 +192,8 @@ Public NDec As Decimal
 
   Public Function SqlRemoto(ByVal MyPaginaServizio As String, ByVal NomeArchivio As String, ByVal MyQuery As String) As String
     Dim Stringaconnessione As String = ""
-    Dim elenco As New System.Net.WebClient
 
     Stringaconnessione = "Provider=Microsoft.Jet.OLEDB.4.0;" & "Data Source=" & NomeArchivio
-
-    Dim NomePagina As String = "?pwd=YOUR_PASSWORD&strconn=" & Stringaconnessione & "&stringasql=" & MyQuery
-    Dim Indirizzo As String = MyPaginaServizio + NomePagina
 
     Dim myUri As New System.Uri(MyPaginaServizio & "?pwd=YOUR_PASSWORD&strconn=" & Uri.EscapeDataString(Stringaconnessione) & "&stringasql=" & Uri.EscapeDataString(MyQuery))
     Dim myWebClient As System.Net.WebRequest = System.Net.WebRequest.Create(myUri)
@@ -237,24 +227,18 @@ Public NDec As Decimal
   Public Function CostoFifo(ByVal idarticolo As Long, ByVal Myquantità As Single, Optional ByVal Alladata As String = "") As Decimal
     Dim storico As ADODB.Recordset
     Dim articolo As ADODB.Recordset
-    Dim quantitàoriginale As Single
     Dim quantità As Single
     Dim costoitem As Quantitacosto
-    Dim costototale As Decimal
     Dim costomedio As Single
-    Dim costomediotot As Decimal
     Dim lista As List(Of Quantitacosto)
 
     Dim i As Integer
     Dim giacenzainiziale As Object
     Dim Rsql As String
-    costototale = 0
-    costomediotot = 0
 
     storico = New ADODB.Recordset
     articolo = New ADODB.Recordset
 
-    quantitàoriginale = 0
 
     lista = New List(Of Quantitacosto)
 
@@ -367,18 +351,12 @@ Public NDec As Decimal
   Public Function CostoMedioFifo(ByVal idarticolo As Long, ByVal MyquantitàIndietro As Single, Optional ByVal MyquantitàInAvanti As Single = 0, Optional ByVal Alladata As String = "") As Decimal
     Dim storico As ADODB.Recordset
     Dim articolo As ADODB.Recordset
-    Dim quantitàoriginale As Single
-    Dim costototale As Decimal
-    Dim costomediotot As Decimal
 
     Dim Rsql As String
-    costototale = 0
-    costomediotot = 0
 
     storico = New ADODB.Recordset
     articolo = New ADODB.Recordset
 
-    quantitàoriginale = 0
 
     If Alladata = "" Then
       Alladata = Today.ToShortDateString
@@ -469,9 +447,7 @@ Public NDec As Decimal
 
   Function CodFortoRag(ByVal Codfor As Integer) As String
     Dim Cliente As ADODB.Recordset
-    Dim pp As ADODB.Recordset
-    pp = New ADODB.Recordset
-    Cliente = pp
+    Cliente = New ADODB.Recordset
 
     Cliente.Open("select * from clienti where codice=" & Codfor, Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
     If Not Cliente.BOF Then

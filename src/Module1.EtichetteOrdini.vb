@@ -12,13 +12,11 @@ Partial Module Module1
     Sub StampaEtichette(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal IniziaRiga As Integer, ByVal iniziacolonna As Integer, Optional ByVal TipoEAN13 As Boolean = True, Optional ByVal nomefile As String = "parameti")
         Dim drawFont As Font
         Dim fs As New StringFormat
-        Dim Riga2 As Object
         ' These Static values survive between PrintPage calls, so the grid position and the next
         ' record id carry over from one page to the next within a print job.
         Static IniziaRigaStatica As Object = IniziaRiga
         Static IniziaColonnaStatica As Object = iniziacolonna - 1
         Static Idetichetta As Object = 0
-        Static Idetichettanotav As Object = 0
         ' Converts millimetres to points (72 / 25.4). Layout values are in mm and the page unit is
         ' Point, so 10 mm gives 28.35, stored as 28 in an Integer.
         Dim ModelloEtichetta As Single = 2.8346457
@@ -59,7 +57,6 @@ Partial Module Module1
         End If
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            Riga2 = testolinea
         End If
         ' Ten font sizes are read, but only riga0 to riga4 (indices 0 to 4) are printed.
         For i = 0 To 9
@@ -138,7 +135,6 @@ Partial Module Module1
             ' The id is stored before the overflow check for the same reason: the record that did
             ' not fit is the resume point.
             Idetichetta = rs("id").Value
-            Idetichettanotav += 1
             IniziaColonnaStatica = IniziaColonnaStatica + 1
 
             If IniziaColonnaStatica > N_Etichette_Width Then
@@ -330,8 +326,6 @@ Partial Module Module1
             rsO.Open("select * from ordini order by id desc LIMIT 1 ", Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             idordineT = rsO("id").Value
         End If
-        Dim data As Object
-        data = rsO("Data").Value
         ragionefor = rsO("DatiCliFor").Value
         rsO.Close()
 

@@ -265,7 +265,6 @@ Partial Module Module1
     ''' exists.
     ''' </summary>
     Public Function PortaCommValida(ByVal myport As String) As String
-        Dim thisPort As New SerialPort
         ' Get a list of serial port names.
         Dim ports() As String = SerialPort.GetPortNames()
         If ports.Length = 0 Then

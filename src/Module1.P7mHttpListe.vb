@@ -329,10 +329,6 @@ Partial Module Module1
         Dim FF As New FrmListaGen
         ActControl = Controllo
         Dim rec As New ADODB.Recordset
-        Dim campo As String
-        Dim tabella As String
-        campo = "codice"
-        tabella = "magazz"
         Dim mys As String = ""
         ' The left join keeps articles that have no supplier, and those rows get a null ragione.
         ' "where true" lets every filter begin with " and".

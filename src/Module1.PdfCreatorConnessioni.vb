@@ -465,10 +465,6 @@ Partial Module Module1
 
     Public Function LEggiValoreXML(ByVal nomefile As String, ByVal Elemento As String, Optional ByVal Elementopadre As String = "")
 
-        Dim reader As New XmlTextReader(nomefile)
-
-
-        Dim valore As String = ""
         Dim valoreritornato As String = ""
         Dim numfile As Integer = FreeFile()
         FileOpen(numfile, nomefile, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)

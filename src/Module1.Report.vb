@@ -206,7 +206,6 @@ Partial Module Module1
     End Function
     Public Sub Mastrino(codice As String, sottoconto As String, dalladata As String, alladata As String)
         Dim RST As ADODB.Recordset = New ADODB.Recordset
-        Dim RSTDett As ADODB.Recordset = New ADODB.Recordset
         Dim RSTx As ADODB.Recordset = New ADODB.Recordset
         Dim RSTy As ADODB.Recordset = New ADODB.Recordset
         Dim RSTcli As ADODB.Recordset = New ADODB.Recordset

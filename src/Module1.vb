@@ -55,7 +55,7 @@ Public Partial Module Module1
         Do While Not RS.EOF
             Dim application As New Microsoft.Office.Interop.Outlook.Application
             Dim item As Microsoft.Office.Interop.Outlook._MailItem = application.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem)
-            Dim testo, chernet, corpor As String
+            Dim testo, corpor As String
             testo = ""
             corpor = ""
             cm = ""
@@ -120,10 +120,8 @@ Public Partial Module Module1
                         testo = Replace(testo, "gg/mm/aaaa", Strings.Format(RS.Fields("data").Value, "d"), 1, -1, vbBinaryCompare)
                         testo = Replace(testo, "000", RS.Fields("progressivo").Value, 1, -1, vbBinaryCompare)
                         item.HTMLBody = testo
-                        chernet = ""
                         Dim allegato As String = ""
                         If File.Exists(nf) Then
-                            chernet = nf
                             allegato = nf
                         End If
                         Dim displayName As String
@@ -133,7 +131,7 @@ Public Partial Module Module1
 
                         Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = item.Attachments
                         Dim attachment As Microsoft.Office.Interop.Outlook.Attachment
-                        attachment = attachments.Add(chernet, , displayName + 1, allegato)
+                        attachment = attachments.Add(allegato, , displayName + 1, allegato)
                         Try
                             ' The flag is set only after Send returns, so a failed send is tried
                             ' again on the next run.
@@ -170,7 +168,7 @@ Public Partial Module Module1
         Do While Not RS.EOF
             Dim application As New Microsoft.Office.Interop.Outlook.Application
             Dim item As Microsoft.Office.Interop.Outlook._MailItem = application.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem)
-            Dim testo, chernet, corpor As String
+            Dim testo, corpor As String
             testo = ""
             corpor = ""
             cm = ""
@@ -192,10 +190,8 @@ Public Partial Module Module1
 
                 testo = corpor
                 item.HTMLBody = testo
-                chernet = ""
                 Dim allegato As String = ""
                 If File.Exists(nf) Then
-                    chernet = nf
                     allegato = nf
                 End If
                 Dim displayName As String
@@ -203,7 +199,7 @@ Public Partial Module Module1
 
                 Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = item.Attachments
                 Dim attachment As Microsoft.Office.Interop.Outlook.Attachment
-                attachment = attachments.Add(chernet, , displayName + 1, allegato)
+                attachment = attachments.Add(allegato, , displayName + 1, allegato)
                 Try
                     item.Send()
                     contam = contam + 1

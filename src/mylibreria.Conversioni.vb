@@ -68,7 +68,6 @@ Partial Module mylibreria
     End Function
     Public Function CheckBar(f) As String
         Dim chk As Integer
-        Dim Myval As Integer
         Dim z As Integer
         Dim k As String
         Dim bc As Integer
@@ -277,18 +276,14 @@ SuccessivaL:
 
 
     Public Function TestoGiustificato(MyTesto As String, e As Printing.PrintPageEventArgs, carattereStampa As Font, AreaWidth As Short) As String
-        Dim intLocation As Integer
-        Dim intPreviousBlankLoc As Integer
         Dim myret As String = ""
         Dim App() As String
-        Dim MyLeght As Short
         Dim F As String = ""
         Dim i, y, z, k As Short
 
         '1)LEGGO LE PAROLE UNA ALLA VOLTA MISURANDO LA STRINGA
         '2)QUANDO LA MISURA ALLA PAROLA APPENA COMPOSTA MI PORTA FUORI DALLA LARGHEZZA COMPOSTA DELL'
         '  AREA AGGIUNGO UNO SPAZIO CIRCOLARMENTE E STAMPO FINCHè LA MISURA è CORRETTA
-        MyLeght = AreaWidth
         App = Split(MyTesto, Space(1))
         k = 5
         For Each Line As String In App
@@ -296,7 +291,6 @@ SuccessivaL:
             ' overflows starts the next line.
             y = e.Graphics.MeasureString(F + IIf(F <> "", " ", "") + Line, carattereStampa).Width
             If y >= AreaWidth - 1 Then
-                Dim ParoleApp() As String = Split(F, Space(1))
                 F = RTrim(F)
                 y = 0
                 ' Spaces are doubled from left to right until the width reaches AreaWidth - k or
@@ -426,15 +420,13 @@ SuccessivaL:
 
     End Sub
     Public Sub puliscicampi(Container As Control)
-        Dim newT As Control, myC As Control
+        Dim myC As Control
 
         For Each myC In Container.Controls
             If TypeOf myC Is TextBox Or TypeOf myC Is TestoG Then
-                newT = myC
-                newT.Text = ""
+                myC.Text = ""
             End If
             If TypeOf myC Is CheckBox Then
-                newT = myC
                 CType(myC, CheckBox).Checked = False
             End If
             ' Recurses into child controls, so nested panels are cleared as well.
@@ -443,7 +435,6 @@ SuccessivaL:
     End Sub
     Public Function ListaTabelle(Myconn As ADODB.Connection, myschema As String) As List(Of String)
         Dim Rs As New ADODB.Recordset
-        Dim a As New TestoG
         Dim strCommand As String = "SELECT * FROM INFORMATION_SCHEMA.TABLES where table_schema='" & Rp(myschema) & "'"
 
 

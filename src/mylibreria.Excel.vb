@@ -28,7 +28,6 @@ Partial Module mylibreria
         End If
         Dim mytabella As New ControlsCollection(myform)
 
-        Dim excelInstalled As Boolean
         Dim regKey As Microsoft.Win32.RegistryKey
         ' Returns without a message when Excel is not registered.
         regKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("Excel.Application", False)
@@ -51,7 +50,6 @@ Partial Module mylibreria
         xlWb.Activate()
 
         For Each foglioexcel As Excel.Worksheet In xlWb.Worksheets
-            Dim myfile As String = ""
             ' The list is built from all controls on the first sheet and reused for the later
             ' sheets.
             If IsNothing(mylistacampi) OrElse mylistacampi.Count = 0 Then
@@ -62,7 +60,6 @@ Partial Module mylibreria
                     Debug.Print(ctrl.Name)
                 Next
             End If
-            Dim indice As Integer = 1
             Dim txt As String = "<<me.text>>"
             Dim rng As Excel.Range = foglioexcel.Cells.Find(txt)
             If Not IsNothing(rng) Then
@@ -220,7 +217,6 @@ Partial Module mylibreria
 
                 End If
 
-                indice += 1
             Next
 
         Next
@@ -243,7 +239,6 @@ Partial Module mylibreria
             oXl.Quit()
 
         ElseIf Not ApriExcel Then
-            Dim mystampante As String = ""
             For I As Integer = 1 To NCopie
                 ' Each pass sends one copy with IgnorePrintAreas. NCopie of 0 or less prints
                 ' nothing.

@@ -74,7 +74,6 @@ Partial Module mylibreria
     End Function
     Function ScriviCampiDaFormMySql(Mytabella As String, MyConn As ADODB.Connection, myform As Control, Optional NomeCampoChiave As String = "ID", Optional Chiave As Long = 0) As Long
         Dim recordDestinazione As New ADODB.Recordset
-        Dim recordSorgente As New ADODB.Recordset
         Dim Mycampo As String = ""
         Dim SCampo As Control
         Dim ctrls As New ControlsCollection(myform)
@@ -150,7 +149,6 @@ Partial Module mylibreria
             Return Testo
         End If
 
-        Dim siz As Integer = Testo.Length
         Return Testo.Substring(0, N)
     End Function
     Public Function EmailAddressCheck(ByVal emailAddress As String) As Boolean
@@ -278,9 +276,6 @@ Partial Module mylibreria
     End Sub
     Sub IncollaCampiForm(myform As Form, campidaescludere As String())
         Dim ctrls As New ControlsCollection(myform)
-        Dim Da As Integer = 0
-        Dim A As Integer = 0
-        Dim nomecampoIniziale As String = ""
         Dim TestoClipBoard As String = ""
         TestoClipBoard = Clipboard.GetText
 

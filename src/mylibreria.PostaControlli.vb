@@ -211,17 +211,8 @@ Partial Module mylibreria
     ''' Returns False without sending when the recipient has no "@".
     ''' </summary>
     Public Function InviaEmailoutlook2(ByVal emaildestinatario As String, ByVal oggetto As String, ByVal messaggio As String, ByVal allegato As String, Optional ByVal da As String = "") As Boolean
-        Dim ritorno As Boolean = False
-        Dim Subject As String = ""
-        Dim Mail As String = ""
         Dim App As Outlook._Application = New Outlook.Application, oMsg As Outlook._MailItem
         oMsg = App.CreateItem(Outlook.OlItemType.olMailItem)
-        Dim HTML As String = ""
-        Dim txtCC As String = ""
-        Dim To_Renamed As String = ""
-        Dim AttachFiles As String = ""
-        AttachFiles = allegato
-        To_Renamed = emaildestinatario
         If InStr(emaildestinatario, "@") = 0 Then
             Exit Function
         End If
@@ -232,18 +223,15 @@ Partial Module mylibreria
             ' Use this account to send the e-mail.
             oMsg.SendUsingAccount = oAccount
         End If
-        oMsg.To = To_Renamed
+        oMsg.To = emaildestinatario
 
         oMsg.Subject = oggetto
-        HTML = messaggio
 
-        oMsg.HTMLBody = HTML
+        oMsg.HTMLBody = messaggio
         Dim File1 As String = ""
-        Dim File2 As String = ""
         ' An attachment path that does not exist is dropped and the mail is sent without it.
-        If File.Exists(AttachFiles) Then
-            File1 = AttachFiles
-            File2 = AttachFiles
+        If File.Exists(allegato) Then
+            File1 = allegato
         End If
 
         Dim ps As String = oMsg.HTMLBody.Length
@@ -252,21 +240,19 @@ Partial Module mylibreria
         If File1 <> "" Then
             ' The position is the body length plus one, which places the attachment after the body
             ' text. The full path is also used as its display name.
-            oAttach = oAttachs.Add(File1, , ps + 1, File2)
+            oAttach = oAttachs.Add(File1, , ps + 1, File1)
         End If
         ' Only SmtpException is caught. Other errors from Outlook propagate to the caller.
         Try
             oMsg.Send()
         Catch ex As Net.Mail.SmtpException
-            ritorno = False
-            Exit Function
+            Return False
         End Try
         oAttach = Nothing
         oAttachs = Nothing
         App = Nothing
         oMsg = Nothing
-        ritorno = True
-        Return ritorno
+        Return True
     End Function
     Public Function GetAccountForEmailAddress(ByVal application As Outlook.Application, ByVal smtpAddress As String) As Outlook.Account
         ' Loop over the Accounts collection of the current Outlook session.

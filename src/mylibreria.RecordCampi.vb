@@ -136,9 +136,7 @@ Partial Module mylibreria
         Dim mydialog As New FrmListaGen
         ActControl = sender
         Dim Rst As New  ADODB.Recordset
-        Dim CartellaCliente As String
         If campo = "" Then campo = sender.name
-        CartellaCliente = Tabella
         Dim libero As String = DirectCast(sender, TextBox).Text
         If FiltroIniziale = False Then libero = ""
         If TotalQuery <> "" Then
@@ -146,7 +144,7 @@ Partial Module mylibreria
         Else
             Dim cmd As New ADODB.Command
             cmd.ActiveConnection = Conn
-            cmd.CommandText = "select distinct(" & campo & ") as voce from " & CartellaCliente & " where " & campo & " like ? " & QueryIniziale & " order by " & campo
+            cmd.CommandText = "select distinct(" & campo & ") as voce from " & Tabella & " where " & campo & " like ? " & QueryIniziale & " order by " & campo
             Dim filtro As String = libero & "%"
             cmd.Parameters.Append(cmd.CreateParameter("libero", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, filtro.Length, filtro))
             Rst.CursorType = ADODB.CursorTypeEnum.adOpenStatic
@@ -233,7 +231,6 @@ Partial Module mylibreria
         Dim ARec As New ADODB.Recordset
         Dim sql As String
         Dim sqlx As String
-        Dim nota As String = ""
 
         If NomeCampoChiaveA = "" Then NomeCampoChiaveA = NomeCampoChiaveDa
 
@@ -248,7 +245,6 @@ Partial Module mylibreria
 
             Dim caratt As String = ""
             Dim caratt2 As String = ""
-            Dim fAggiungi As Boolean = True
             If nomecampo = "NOTE" Or nomecampo = "PASSWORD" Then
                 caratt = "`"
                 caratt2 = "`"

@@ -18,8 +18,6 @@ Partial Module mylibreria
 
         Dim lista As New ControlsCollection(myform)
 
-        Dim daincludere As Boolean = False
-
         '1 CONTROLLO WORD PRESENTE
         Dim word_key As Microsoft.Win32.RegistryKey
         ' Looks up the Word ProgID before creating Word.Application, so a machine without Word
@@ -30,9 +28,6 @@ Partial Module mylibreria
         End If
 
         Dim appWd As New Microsoft.Office.Interop.Word.Application
-        Dim dato As String
-        Dim ritorno As String
-        Dim index As Integer
 
 
         'Caricamento record da stampare
@@ -55,8 +50,6 @@ Partial Module mylibreria
 
         appWd.Visible = False
 
-        dato = ""
-
         'COSTRUZIONE DEI CAMPI
         If IsNothing(mylistacampi) OrElse mylistacampi.Count = 0 Then
             mylistacampi = New List(Of String)
@@ -70,7 +63,6 @@ Partial Module mylibreria
         End If
 
         '2 ELABORAZIONE CAMPI CON REPLACE
-        index = 1
         Dim stringavecchia As String
         Dim stringanuova As String
 
@@ -219,8 +211,6 @@ Partial Module mylibreria
 
             End If
 
-            index += 1
-
         Next
 
         ' Marking the copy as saved lets Close and Quit run without a save prompt.
@@ -261,8 +251,6 @@ Partial Module mylibreria
                 ' Otherwise the document is printed NCopie times, and a value of 0 or less prints
                 ' nothing.
                 If Not ApriExcel Then
-
-                    ritorno = ""
 
                     For xm As Integer = 1 To NCopie
 
