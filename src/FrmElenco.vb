@@ -34,7 +34,7 @@ Public Class FrmElenco
         Static rowToPrint As Short = -1
         Dim leftMargin As Integer = 10
         Dim topMargin As Integer = 10
-        Dim gPage As Short
+        Dim colonna As Short
         Dim misura As SizeF
 
         ' Every coordinate below is scaled by the Zoom X and Zoom Y boxes; "1" in both prints at
@@ -72,20 +72,20 @@ Public Class FrmElenco
         formato = New Font("Verdana", 10, FontStyle.Regular)
         formato = griglia.DefaultCellStyle.Font
         xPos = CShort(leftMargin)
-        For gPage = 0 To griglia.ColumnCount - 1
-            If griglia.Columns(gPage).Visible = True Then
+        For colonna = 0 To griglia.ColumnCount - 1
+            If griglia.Columns(colonna).Visible = True Then
                 ' Each printed column is its grid width plus 10, and xPos moves by the same step,
                 ' so headings and rows stay aligned.
-                Dim rect2 As New RectangleF(xPos, myHeight, griglia.Columns(gPage).Width + 10, rowHeight)
-                Dim rect22 As New Rectangle(xPos, myHeight, griglia.Columns(gPage).Width + 10, rowHeight)
+                Dim rect2 As New RectangleF(xPos, myHeight, griglia.Columns(colonna).Width + 10, rowHeight)
+                Dim rect22 As New Rectangle(xPos, myHeight, griglia.Columns(colonna).Width + 10, rowHeight)
                 myFmt.Alignment = StringAlignment.Near
                 If griglia.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
-                If griglia.Columns(gPage).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
-                If griglia.Columns(gPage).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then myFmt.Alignment = StringAlignment.Far
+                If griglia.Columns(colonna).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
+                If griglia.Columns(colonna).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then myFmt.Alignment = StringAlignment.Far
                 e.Graphics.FillRectangle(Brushes.LightGray, rect22)
                 e.Graphics.DrawRectangle(Pens.Black, rect22)
-                e.Graphics.DrawString(griglia.Columns(gPage).HeaderText, formato, Brushes.Black, rect2, myFmt)
-                xPos += griglia.Columns(gPage).Width + 10
+                e.Graphics.DrawString(griglia.Columns(colonna).HeaderText, formato, Brushes.Black, rect2, myFmt)
+                xPos += griglia.Columns(colonna).Width + 10
             End If
         Next
         myHeight += rowHeight
@@ -94,17 +94,17 @@ Public Class FrmElenco
         Do While rowToPrint < griglia.RowCount - 1
             rowToPrint += 1
             xPos = CShort(leftMargin)
-            For gPage = 0 To griglia.ColumnCount - 1
-                If griglia.Columns(gPage).Visible = True Then
-                    Dim rect2 As New RectangleF(xPos, myHeight, griglia.Columns(gPage).Width + 10, griglia.Rows(rowToPrint).Height)
-                    Dim rect22 As New Rectangle(xPos, myHeight, griglia.Columns(gPage).Width + 10, griglia.Rows(rowToPrint).Height)
+            For colonna = 0 To griglia.ColumnCount - 1
+                If griglia.Columns(colonna).Visible = True Then
+                    Dim rect2 As New RectangleF(xPos, myHeight, griglia.Columns(colonna).Width + 10, griglia.Rows(rowToPrint).Height)
+                    Dim rect22 As New Rectangle(xPos, myHeight, griglia.Columns(colonna).Width + 10, griglia.Rows(rowToPrint).Height)
                     myFmt.Alignment = StringAlignment.Near
                     If griglia.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
-                    If griglia.Columns(gPage).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
-                    If griglia.Columns(gPage).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then myFmt.Alignment = StringAlignment.Far
+                    If griglia.Columns(colonna).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter Then myFmt.Alignment = StringAlignment.Center
+                    If griglia.Columns(colonna).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then myFmt.Alignment = StringAlignment.Far
                     e.Graphics.DrawRectangle(Pens.Black, rect22)
-                    e.Graphics.DrawString(NullotoVuoto(griglia.Item(gPage, rowToPrint).Value), formato, Brushes.Black, rect2, myFmt)
-                    xPos += griglia.Columns(gPage).Width + 10
+                    e.Graphics.DrawString(NullotoVuoto(griglia.Item(colonna, rowToPrint).Value), formato, Brushes.Black, rect2, myFmt)
+                    xPos += griglia.Columns(colonna).Width + 10
                 End If
             Next
             myHeight += griglia.Rows(rowToPrint).Height

@@ -128,7 +128,7 @@ Partial Module Module1
                 MsgBox("Impossibile raggiungere l'indirizzo " & rsParamPc.Fields("ipaddressecr").Value, vbExclamation)
                 Exit Sub
             End If
-            Dim diffTimeDateTime As DateTime
+            Dim inizioAttesa As DateTime
             ' With Unicaconnessioneecr set, one connection carries every command and is closed
             ' after the loop. With it cleared, each write and each reply read opens its own
             ' connection and closes it after use.
@@ -161,11 +161,11 @@ Partial Module Module1
                     Comandoletto = ""
 
 
-                    diffTimeDateTime = Now
+                    inizioAttesa = Now
 
                     ' Waits up to about 10 seconds for the first reply bytes. DoEvents keeps the
                     ' form responsive, so other UI events can run in the middle of a send.
-                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < 10
+                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, inizioAttesa, Now) < 10
                         System.Windows.Forms.Application.DoEvents()
                     Loop
                     If tcpClient.Available > 0 Then
@@ -201,9 +201,9 @@ Partial Module Module1
                     ComandoLettoDiagnostica = ""
 
 
-                    diffTimeDateTime = Now
+                    inizioAttesa = Now
 
-                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, diffTimeDateTime, Now) < 10
+                    Do While tcpClient.Available = 0 And DateDiff(DateInterval.Second, inizioAttesa, Now) < 10
                         System.Windows.Forms.Application.DoEvents()
                     Loop
                     If tcpClient.Available > 0 Then
@@ -491,8 +491,8 @@ Partial Module Module1
                     scadenza = DateAdd(DateInterval.Day, -1, scadenza)
                 End If
             Else
-                Dim dataQuindiciPrimiGiorni As DateTime = DateAdd(tipodataScadenzaListaSuccessive, valoreScadenzaListaSuccessive, data2)
-                data3 = DateAdd(tipodataScadenzaFrequenza, valoreScadenzaFrequenza * (r - 2), dataQuindiciPrimiGiorni)
+                Dim dataDecorrenza As DateTime = DateAdd(tipodataScadenzaListaSuccessive, valoreScadenzaListaSuccessive, data2)
+                data3 = DateAdd(tipodataScadenzaFrequenza, valoreScadenzaFrequenza * (r - 2), dataDecorrenza)
                 scadenza = data3
                 If rs.Fields("TipoScadenza1").Value = 1 Then
                     scadenza = DateAdd(DateInterval.Month, 1, scadenza)

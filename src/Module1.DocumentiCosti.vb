@@ -161,7 +161,7 @@ Public NDec As Decimal
     End With
     ARTICOLI.Close()
 
-    Dim ImporTotte As Decimal
+    Dim ImportoTotale As Decimal
 
     ivatotimponibile = ImponibileTotaleLordo - ImponibileTotale
 
@@ -172,22 +172,22 @@ Public NDec As Decimal
 
     ImponibileTotale = ImponibileTotaleLordo - ivatotimponibile
 
-    ImporTotte = ImponibileTotaleLordo + ivatotimponibile
+    ImportoTotale = ImponibileTotaleLordo + ivatotimponibile
 
-    RicalcolaTotaledocumento = ImporTotte
+    RicalcolaTotaledocumento = ImportoTotale
   End Function
 
   Public Function codiceivaCarico_func(ByVal codiceivavendita As Integer, ByVal cod_ivaCarico As Integer) As Object
 
-    Dim retXr As Double
+    Dim ritorno As Double
 
-    retXr = CdblX(codiceivavendita)
+    ritorno = CdblX(codiceivavendita)
 
     If CdblX(cod_ivaCarico) <> 0 Then
-      retXr = CdblX(cod_ivaCarico)
+      ritorno = CdblX(cod_ivaCarico)
     End If
 
-    Return (retXr)
+    Return (ritorno)
   End Function
 
   Public Function SqlRemoto(ByVal MyPaginaServizio As String, ByVal NomeArchivio As String, ByVal MyQuery As String) As String
@@ -196,10 +196,10 @@ Public NDec As Decimal
     Stringaconnessione = "Provider=Microsoft.Jet.OLEDB.4.0;" & "Data Source=" & NomeArchivio
 
     Dim myUri As New System.Uri(MyPaginaServizio & "?pwd=YOUR_PASSWORD&strconn=" & Uri.EscapeDataString(Stringaconnessione) & "&stringasql=" & Uri.EscapeDataString(MyQuery))
-    Dim myWebClient As System.Net.WebRequest = System.Net.WebRequest.Create(myUri)
+    Dim myWebRequest As System.Net.WebRequest = System.Net.WebRequest.Create(myUri)
 
     ' Get a WebResponse from the WebRequest.
-    Dim myWebResponse As System.Net.WebResponse = myWebClient.GetResponse
+    Dim myWebResponse As System.Net.WebResponse = myWebRequest.GetResponse
 
     ' Get a stream from the WebResponse.
     Dim myResponseStream As System.IO.Stream = myWebResponse.GetResponseStream

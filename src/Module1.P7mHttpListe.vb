@@ -84,26 +84,26 @@ Partial Module Module1
             If System.IO.File.Exists(Nomefile) = False Then
                 Return ""
             End If
-            Dim MyQueryFile As System.IO.FileInfo
-            MyQueryFile = My.Computer.FileSystem.GetFileInfo(Nomefile)
+            Dim FileFirmato As System.IO.FileInfo
+            FileFirmato = My.Computer.FileSystem.GetFileInfo(Nomefile)
 
             Dim MyH As String
             Dim MyA As String
-            Dim mypixStr(4) As String
+            Dim FineDichiarazione(4) As String
             Dim i As Integer
             Dim j As Integer
-            Dim myAPi As Integer
-            Dim myFF As Integer
+            Dim codice As Integer
+            Dim inizio As Integer
 
 
             ' The signed file is read as UTF-8 text, so the bytes that wrap the signature become
             ' characters that are stripped later.
-            MyH = System.IO.File.ReadAllText(MyQueryFile.FullName, Encoding.UTF8)
-            mypixStr(0) = """?>"
-            mypixStr(1) = """ ?>"
-            mypixStr(2) = "'?>"
-            mypixStr(3) = "' ?>"
-            mypixStr(4) = "'?>"
+            MyH = System.IO.File.ReadAllText(FileFirmato.FullName, Encoding.UTF8)
+            FineDichiarazione(0) = """?>"
+            FineDichiarazione(1) = """ ?>"
+            FineDichiarazione(2) = "'?>"
+            FineDichiarazione(3) = "' ?>"
+            FineDichiarazione(4) = "'?>"
 
             MyA = ""
             j = 0
@@ -115,8 +115,8 @@ Partial Module Module1
             'toglie codici OCTET
             While 1 = 1
                 myCancella = False
-                For myAPi = 1 To 4
-                    j = InStr(MyA, Chr(myAPi), CompareMethod.Binary)
+                For codice = 1 To 4
+                    j = InStr(MyA, Chr(codice), CompareMethod.Binary)
                     If j > 0 Then
                         ' Pass one removes a control character together with the three characters
                         ' after it (a chunk header such as 04 82 03 E8), but only when the second
@@ -134,11 +134,11 @@ Partial Module Module1
 
             While 1 = 1
                 myCancella = False
-                For myAPi = 1 To 4
+                For codice = 1 To 4
                     ' Pass two removes any character with code 1 to 4 that pass one left behind,
                     ' with the character after it (a chunk header such as 04 41), one occurrence
                     ' per code each pass, until none remain.
-                    j = InStr(MyA, Chr(myAPi), CompareMethod.Binary)
+                    j = InStr(MyA, Chr(codice), CompareMethod.Binary)
                     If j > 0 Then
                         MyA = MyA.Substring(0, j - 1) & MyA.Substring(j + 1)
                         myCancella = True
@@ -148,19 +148,19 @@ Partial Module Module1
             End While
             MyH = MyA
 
-            myFF = InStr(MyH, "<", CompareMethod.Binary)
+            inizio = InStr(MyH, "<", CompareMethod.Binary)
             i = 1
             ' The text starts right after the last XML declaration ending that is found, trying
             ' the patterns in array order. If none is found, it starts at the first "<".
-            For Each myS As String In mypixStr
+            For Each myS As String In FineDichiarazione
                 i = InStrRev(MyH, myS, -1, CompareMethod.Binary)
-                If i Then myFF = i + myS.Length : Exit For
+                If i Then inizio = i + myS.Length : Exit For
             Next
             j = InStrRev(MyH, "FatturaElettronica>", -1, CompareMethod.Binary)
             ' The start index is 1-based, so it is shifted by one. The length runs up to and
-            ' including the ">" of the last "FatturaElettronica>". For example, myFF = 40 and j =
+            ' including the ">" of the last "FatturaElettronica>". For example, inizio = 40 and j =
             ' 1000 give Substring(39, 979), which ends at index 1017.
-            MyA = MyH.Substring(myFF - 1, j - (myFF) + "FatturaElettronica>".Length)
+            MyA = MyH.Substring(inizio - 1, j - (inizio) + "FatturaElettronica>".Length)
             i = -1
             While i < MyA.Length - 1
                 i += 1

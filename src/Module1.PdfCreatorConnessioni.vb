@@ -116,7 +116,7 @@ Partial Module Module1
     Function FromRtf(ByVal rtf As System.Windows.Forms.RichTextBox) As String
 
         ' Saved so the original formatted content can be put back after the in-place replacements.
-        Dim ritorno As String = rtf.Rtf
+        Dim rtfOriginale As String = rtf.Rtf
 
         Dim bold As Boolean = False
         Dim italic As Boolean = False
@@ -198,7 +198,7 @@ Partial Module Module1
         End While
 
         rtf.SelectAll()
-        rtf.SelectedRtf = ritorno
+        rtf.SelectedRtf = rtfOriginale
 
         Return html & "</span></div>"
     End Function
@@ -240,33 +240,33 @@ Partial Module Module1
                         Dim myGrid As DataGridView = CType(myform.Controls(cellamemoria), DataGridView)
                         Dim colonnatarget As String = mysheetmacro.Cells(i, 1).value.ToString.Trim
                         ' Only the first character is read as the column letter, so "C5" gives
-                        ' riga 3 and colonna 5: riga carries the column and colonna the row.
-                        Dim riga As Integer = Asc(colonnatarget.Substring(0, 1).ToUpper()) - 64
-                        Dim colonna As Integer = CdblX(Mid(colonnatarget, 2))
+                        ' colonna 3 and riga 5.
+                        Dim colonna As Integer = Asc(colonnatarget.Substring(0, 1).ToUpper()) - 64
+                        Dim riga As Integer = CdblX(Mid(colonnatarget, 2))
                         Dim j As Integer
 
-                        If riga > 0 And colonna > 0 Then
+                        If colonna > 0 And riga > 0 Then
 
                             ' Header texts go on the address row, one column per grid column,
                             ' starting at the address column.
                             For j = 0 To myGrid.ColumnCount - 1
-                                mysheet.Cells(colonna, riga + j).value = myGrid.Columns(j).HeaderText
+                                mysheet.Cells(riga, colonna + j).value = myGrid.Columns(j).HeaderText
                             Next
 
                             Dim k As Integer = -1
                             Dim q As Integer = myGrid.RowCount
 
-                            ' Inserting q rows before row colonna+2 pushes the template content
+                            ' Inserting q rows before row riga+2 pushes the template content
                             ' below the table down. With the header on row 5 and 3 grid rows, rows
                             ' 7-9 are inserted, data goes to rows 6-8, and the old row 7 ends up
                             ' at row 10.
-                            mysheet.Rows(colonna + 2).Resize(q).insert
+                            mysheet.Rows(riga + 2).Resize(q).insert
 
 
                             For kk As Integer = 0 To myGrid.RowCount - 1
                                 k += 1
                                 For w As Integer = 0 To myGrid.ColumnCount - 1
-                                    mysheet.Cells(colonna + k + 1, riga + w).value() = myGrid.Rows(kk).Cells(w).Value
+                                    mysheet.Cells(riga + k + 1, colonna + w).value() = myGrid.Rows(kk).Cells(w).Value
                                 Next
                             Next
                         End If
@@ -282,10 +282,10 @@ Partial Module Module1
                             mysheet.Cells.Replace(oldvalue, newValue, 2, 1, False, False, False)
                         Else
 
-                            Dim riga As Integer = Asc(cellamemoria.Substring(0, 1).ToUpper()) - 64
-                            Dim colonna As Integer = CdblX(Mid(cellamemoria, 2))
-                            If riga > 0 And colonna > 0 Then
-                                mysheet.Cells(colonna, riga).value = myform.Controls(mysheetmacro.Cells(i, 2).value.ToString).Text
+                            Dim colonna As Integer = Asc(cellamemoria.Substring(0, 1).ToUpper()) - 64
+                            Dim riga As Integer = CdblX(Mid(cellamemoria, 2))
+                            If colonna > 0 And riga > 0 Then
+                                mysheet.Cells(riga, colonna).value = myform.Controls(mysheetmacro.Cells(i, 2).value.ToString).Text
                             End If
                         End If
                     End If
@@ -326,8 +326,8 @@ Partial Module Module1
 
             ' A code is returned only when the lookup does not give back the same code, meaning no
             ' magazz row has it; otherwise a new code is drawn.
-            Dim Resto As String = PrimoCampoPrimoRecord("Select codicebarre from magazz where codicebarre='" & codicebase & "'", Nothing)
-            If Resto <> codicebase Then
+            Dim Trovato As String = PrimoCampoPrimoRecord("Select codicebarre from magazz where codicebarre='" & codicebase & "'", Nothing)
+            If Trovato <> codicebase Then
                 Return codicebase
             End If
         Loop
@@ -358,7 +358,7 @@ Partial Module Module1
 
     Public Sub InvioStringaACustomXonXoff(ByVal myTesto As String)
         Dim myrec As New ADODB.Recordset
-        Dim Posta As New SerialPort
+        Dim PortaSeriale As New SerialPort
         Dim vel() As String
         myrec.Open("select * from parametriperpc where identificativopc=" & IdentificativoPc, Conn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
@@ -370,25 +370,25 @@ Partial Module Module1
             porta = PortaCommValida(porta)
 
             Try
-                Posta.PortName = porta
+                PortaSeriale.PortName = porta
                 ' The speed field holds "baud,parity,databits,threshold", for example
                 ' "9600,N,8,1". Parity other than N or E leaves the port's default.
                 vel = Split(myrec.Fields("CommXonXoffVelocità").Value.ToString.Trim, ",")
-                Posta.BaudRate = vel(0)
+                PortaSeriale.BaudRate = vel(0)
                 Select Case vel(1)
 
                     Case "N"
-                        Posta.Parity = Parity.None
+                        PortaSeriale.Parity = Parity.None
 
                     Case "E"
-                        Posta.Parity = Parity.Even
+                        PortaSeriale.Parity = Parity.Even
                 End Select
-                Posta.DataBits = vel(2)
-                Posta.ReceivedBytesThreshold = vel(3)
-                Posta.Open()
-                Posta.DiscardOutBuffer()
-                Posta.Write(myTesto)
-                Posta.Close()
+                PortaSeriale.DataBits = vel(2)
+                PortaSeriale.ReceivedBytesThreshold = vel(3)
+                PortaSeriale.Open()
+                PortaSeriale.DiscardOutBuffer()
+                PortaSeriale.Write(myTesto)
+                PortaSeriale.Close()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Critical)
 
@@ -405,7 +405,7 @@ Partial Module Module1
 
         Dim miaConn As New ADODB.Connection
         Dim Myelencodsn As String
-        Dim MyDrive As String
+        Dim MyDriver As String
         Dim MyServer As String
         Dim MYDatabase As String
         Dim MyUsername As String
@@ -413,7 +413,7 @@ Partial Module Module1
 
         Myelencodsn = ""
 
-        MyDrive = "Driver={MySQL ODBC 5.1 Driver}"
+        MyDriver = "Driver={MySQL ODBC 5.1 Driver}"
         ' Server, database and credentials are this PC's settings in valoridefault.ini.
         MyServer = Valoredefault("L", "PrestashopServer")
         MYDatabase = Valoredefault("L", "PrestashopDatabase")
@@ -422,7 +422,7 @@ Partial Module Module1
         ' The string is also kept in the shared StringaConnessioneMySql. The caller owns the
         ' returned open connection and must close it.
         StringaConnessioneMySql = ""
-        StringaConnessioneMySql = StringaConnessioneMySql & MyDrive & ";"
+        StringaConnessioneMySql = StringaConnessioneMySql & MyDriver & ";"
         StringaConnessioneMySql = StringaConnessioneMySql & "server=" & MyServer & ";"
         StringaConnessioneMySql = StringaConnessioneMySql & "user=" & MyUsername & ";"
         StringaConnessioneMySql = StringaConnessioneMySql & "database=" & MYDatabase & ";"

@@ -124,14 +124,14 @@ Public Partial Module Module1
                         If File.Exists(nf) Then
                             allegato = nf
                         End If
-                        Dim displayName As String
+                        Dim posizione As String
                         ' The body length, held as a string, is added to 1 numerically below, so a
                         ' 1200-character body gives position 1201, after the text.
-                        displayName = item.HTMLBody.Length
+                        posizione = item.HTMLBody.Length
 
                         Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = item.Attachments
                         Dim attachment As Microsoft.Office.Interop.Outlook.Attachment
-                        attachment = attachments.Add(allegato, , displayName + 1, allegato)
+                        attachment = attachments.Add(allegato, , posizione + 1, allegato)
                         Try
                             ' The flag is set only after Send returns, so a failed send is tried
                             ' again on the next run.
@@ -194,12 +194,12 @@ Public Partial Module Module1
                 If File.Exists(nf) Then
                     allegato = nf
                 End If
-                Dim displayName As String
-                displayName = item.HTMLBody.Length
+                Dim posizione As String
+                posizione = item.HTMLBody.Length
 
                 Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = item.Attachments
                 Dim attachment As Microsoft.Office.Interop.Outlook.Attachment
-                attachment = attachments.Add(allegato, , displayName + 1, allegato)
+                attachment = attachments.Add(allegato, , posizione + 1, allegato)
                 Try
                     item.Send()
                     contam = contam + 1

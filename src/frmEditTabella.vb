@@ -9,7 +9,7 @@ Public Class frmEditTabella
         Me.Close()
     End Sub
 
-    Private Sub frmtaglie_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmEditTabella_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         If MyConn.State = ObjectStateEnum.adStateClosed Then MyConn = Conn
         If IsNothing(MyConn) Then MyConn = Conn
         Me.Text = "Edit tabella (" & mytabella & ")"

@@ -26,7 +26,7 @@ Partial Module mylibreria
             MsgBox("File modello " & mypath & " non trovato.", vbCritical)
             Exit Sub
         End If
-        Dim mytabella As New ControlsCollection(myform)
+        Dim mycontrolli As New ControlsCollection(myform)
 
         Dim regKey As Microsoft.Win32.RegistryKey
         ' Returns without a message when Excel is not registered.
@@ -55,7 +55,7 @@ Partial Module mylibreria
             If IsNothing(mylistacampi) OrElse mylistacampi.Count = 0 Then
                 mylistacampi = New List(Of String)()
                 Dim ctrl As Control
-                For Each ctrl In mytabella.Controls
+                For Each ctrl In mycontrolli.Controls
                     mylistacampi.Add(ctrl.Name)
                     Debug.Print(ctrl.Name)
                 Next
@@ -94,10 +94,10 @@ Partial Module mylibreria
             For Each nomecampo As String In mylistacampi
 
                 ' Names that match no control are skipped. PictureBox controls get no replacement.
-                If nomecampo <> "" AndAlso mytabella.Controls.Contains(nomecampo) Then
-                    If TypeOf (mytabella.Controls(nomecampo)) Is DataGridView Then
+                If nomecampo <> "" AndAlso mycontrolli.Controls.Contains(nomecampo) Then
+                    If TypeOf (mycontrolli.Controls(nomecampo)) Is DataGridView Then
                         Dim griglia As Boolean = False
-                        Dim tbl As DataGridView = mytabella.Controls(nomecampo)
+                        Dim tbl As DataGridView = mycontrolli.Controls(nomecampo)
 
                         For I As Integer = 0 To tbl.ColumnCount - 1
 
@@ -164,20 +164,20 @@ Partial Module mylibreria
                     Else
 
 
-                        If TypeOf (mytabella.Controls(nomecampo)) Is CheckBox Then
+                        If TypeOf (mycontrolli.Controls(nomecampo)) Is CheckBox Then
 
                             Dim txtcampo As String = "<<" & nomecampo & ">>"
                             Dim campodatabella As Excel.Range = foglioexcel.Cells.Find(txtcampo)
                             If Not IsNothing(campodatabella) Then
                                 Dim valore As String
-                                valore = IIf(CType(mytabella.Controls(nomecampo), CheckBox).Checked, "SI", "NO")
+                                valore = IIf(CType(mycontrolli.Controls(nomecampo), CheckBox).Checked, "SI", "NO")
 
 
                                 foglioexcel.Cells.Replace(txtcampo, valore, 2, 1, False, False, False)
                             End If
 
 
-                        ElseIf TypeOf (mytabella.Controls(nomecampo)) Is PictureBox Then
+                        ElseIf TypeOf (mycontrolli.Controls(nomecampo)) Is PictureBox Then
 
 
 
@@ -187,7 +187,7 @@ Partial Module mylibreria
                             Dim campodatabella As Excel.Range = foglioexcel.Cells.Find(txtcampo)
                             If Not IsNothing(campodatabella) Then
                                 Dim valore As String
-                                valore = mytabella.Controls(nomecampo).Text.ToString.Replace(vbCr, "")
+                                valore = mycontrolli.Controls(nomecampo).Text.ToString.Replace(vbCr, "")
                                 Dim lista As New List(Of String)
 
                                 ' Empty text still gets one replacement, so the placeholder is

@@ -90,12 +90,12 @@ Partial Module mylibreria
         With recordDestinazione
             For Each fld As ADODB.Field In .Fields
                 Mycampo = UCase(fld.Name)
-                Dim Aperento As String = ""
-                Dim Achiudo As String = ""
+                Dim Apertura As String = ""
+                Dim Chiusura As String = ""
                 Dim Valido As Boolean = True
                 If Mycampo = "NOTE" Or Mycampo = "PASSWORD" Then
-                    Aperento = "`"
-                    Achiudo = "`"
+                    Apertura = "`"
+                    Chiusura = "`"
                 End If
                 If Not fld.Properties("IsAutoIncrement").Value And ctrls.Controls.Contains(Mycampo) Then
                     SCampo = ctrls.Controls(Mycampo)
@@ -121,7 +121,7 @@ Partial Module mylibreria
                                 CampiAggiornare &= "," & fld.Name & "=?"
                                 AggiungiParametroTesto(comando, RValuta(CdblX(SCampo.Text)))
                             Else
-                                CampiAggiornare &= "," & Aperento & fld.Name & Achiudo & "=?"
+                                CampiAggiornare &= "," & Apertura & fld.Name & Chiusura & "=?"
                                 AggiungiParametroTesto(comando, SCampo.Text)
                             End If
                         End If

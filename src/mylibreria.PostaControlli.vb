@@ -534,10 +534,10 @@ Public Class ProgressCell
         ' A value that is not numeric draws as 0 %.
         Double.TryParse(value.ToString, pct)
         Dim str As String = pct.ToString & " %"
-        Dim ArialBold As New System.Drawing.Font("Verdana", 10, FontStyle.Regular)
+        Dim carattere As New System.Drawing.Font("Verdana", 10, FontStyle.Regular)
 
-        Dim Width As Integer = CInt(g.MeasureString(str, ArialBold).Width)
-        Dim Height As Integer = CInt(g.MeasureString(str, ArialBold).Height)
+        Dim Width As Integer = CInt(g.MeasureString(str, carattere).Width)
+        Dim Height As Integer = CInt(g.MeasureString(str, carattere).Height)
         g.DrawRectangle(Pens.Black, 2, 2, GetSize(rowIndex).Width - 6, GetSize(rowIndex).Height - 6)
         ' The fill scales with the inner width. Example: a cell 106 px wide at 50 % fills
         ' (106-6)*50/100 = 50 px. Values are not clamped, so a value above 100 draws past the
@@ -546,9 +546,9 @@ Public Class ProgressCell
         Dim rectF1 As New RectangleF(0, 0, p.Width, p.Height)
         Dim format As New StringFormat
         format.Alignment = StringAlignment.Center
-        g.DrawString(str, ArialBold, Brushes.Red, rectF1, format)
+        g.DrawString(str, carattere, Brushes.Red, rectF1, format)
         g.Dispose()
-        ArialBold.Dispose()
+        carattere.Dispose()
         Return p
     End Function
 

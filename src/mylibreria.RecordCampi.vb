@@ -7,13 +7,13 @@ Partial Module mylibreria
 
     Public Function ListaCampi(ByVal Myconn As ADODB.Connection, ByVal mytabella As String) As List(Of String)
         Dim mylista As New List(Of String)
-        Dim Filia As New ADODB.Recordset
+        Dim Rst As New ADODB.Recordset
 
-        Filia.Open("select * from " & mytabella & " limit 1", Myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-        For Each mycampo As ADODB.Field In Filia.Fields
+        Rst.Open("select * from " & mytabella & " limit 1", Myconn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        For Each mycampo As ADODB.Field In Rst.Fields
             mylista.Add(mycampo.Name)
         Next
-        Filia.Close()
+        Rst.Close()
         Return mylista
     End Function
 

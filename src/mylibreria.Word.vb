@@ -133,7 +133,7 @@ Partial Module mylibreria
                                     rigacampo = irx
                                     '_se la prima riga e' quella giusta 
                                     For iky = 1 To tab.Columns.Count
-                                        Dim nomecampo As Integer = 0
+                                        Dim numerocolonna As Integer = 0
                                         Dim testo2 As String = tab.Cell(rigacampo, iky).Range.Text
                                         If CampiCompresiTra(testo2, "<<", ">>").Count > 0 Then
                                             ' The last two characters of the first "<<...>>" tag
@@ -141,9 +141,9 @@ Partial Module mylibreria
                                             ' visible grid columns, so "_03" means the third
                                             ' visible column. Cells without a tag get 0 and are
                                             ' left untouched when rows are filled.
-                                            nomecampo = Int(Microsoft.VisualBasic.Right(CampiCompresiTra(testo2, "<<", ">>")(0), 2))
+                                            numerocolonna = Int(Microsoft.VisualBasic.Right(CampiCompresiTra(testo2, "<<", ">>")(0), 2))
                                         End If
-                                        Campiinseriti.Add(nomecampo)
+                                        Campiinseriti.Add(numerocolonna)
                                     Next
                                     trovatoCampo = True
                                     Exit For
