@@ -19,11 +19,11 @@ Partial Module Module1
         Static Idetichetta As Object = 0
         ' Converts millimetres to points (72 / 25.4). Layout values are in mm and the page unit is
         ' Point, so 10 mm gives 28.35, stored as 28 in an Integer.
-        Dim ModelloEtichetta As Single = 2.8346457
+        Dim MmInPunti As Single = 2.8346457
         Dim pointsize(10) As Integer
         Dim ff As Integer
 
-        Dim intero As Integer
+        Dim LarghezzaEan13 As Integer
         Dim a As String
 
         ' A value of -1 marks a finished job, so the next job starts again from the requested row
@@ -53,7 +53,7 @@ Partial Module Module1
         ' more, and any that are missing keep their defaults.
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            intero = CdblX(testolinea)
+            LarghezzaEan13 = CdblX(testolinea)
         End If
         If Not EOF(ff) Then
             Input(ff, testolinea)
@@ -70,29 +70,29 @@ Partial Module Module1
             FileClose(ff)
             Exit Sub
         End If
-        Dim font_prezzo As Integer = 1
+        Dim RigheTesto As Integer = 1
         Dim ImgLeft As Integer
         Dim ImgTop As Integer
-        Dim Wimg As Integer
+        Dim FontPrezzo As Integer
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            ImgLeft = CdblX(testolinea) * ModelloEtichetta
+            ImgLeft = CdblX(testolinea) * MmInPunti
         End If
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            ImgTop = CdblX(testolinea) * ModelloEtichetta
+            ImgTop = CdblX(testolinea) * MmInPunti
         End If
 
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            Wimg = CdblX(testolinea)
+            FontPrezzo = CdblX(testolinea)
         End If
         If Not EOF(ff) Then
             Input(ff, testolinea)
-            font_prezzo = CdblX(testolinea)
+            RigheTesto = CdblX(testolinea)
         End If
         ' A zero here would make every text line zero points high and hide it.
-        If font_prezzo = 0 Then font_prezzo = 1
+        If RigheTesto = 0 Then RigheTesto = 1
 
         'riga aggiuntiva
         Dim left_ra As Integer = 0
@@ -104,10 +104,10 @@ Partial Module Module1
             ' four comma-separated values. If the count is not exactly four, all four stay 0.
             testolinea = LineInput(ff)
             If testolinea.Split(",").Length = 4 Then
-                left_ra = CdblX(testolinea.Split(",")(0)) * ModelloEtichetta
-                Top_ra = CdblX(testolinea.Split(",")(1)) * ModelloEtichetta
-                width_ra = CdblX(testolinea.Split(",")(2)) * ModelloEtichetta
-                Height_ra = CdblX(testolinea.Split(",")(3)) * ModelloEtichetta
+                left_ra = CdblX(testolinea.Split(",")(0)) * MmInPunti
+                Top_ra = CdblX(testolinea.Split(",")(1)) * MmInPunti
+                width_ra = CdblX(testolinea.Split(",")(2)) * MmInPunti
+                Height_ra = CdblX(testolinea.Split(",")(3)) * MmInPunti
             End If
         End If
         'immagine aggiuntiva
@@ -118,10 +118,10 @@ Partial Module Module1
         If Not EOF(ff) Then
             testolinea = LineInput(ff)
             If testolinea.Split(",").Length = 4 Then
-                left_ia = CdblX(testolinea.Split(",")(0)) * ModelloEtichetta
-                Top_ia = CdblX(testolinea.Split(",")(1)) * ModelloEtichetta
-                width_ia = CdblX(testolinea.Split(",")(2)) * ModelloEtichetta
-                Height_ia = CdblX(testolinea.Split(",")(3)) * ModelloEtichetta
+                left_ia = CdblX(testolinea.Split(",")(0)) * MmInPunti
+                Top_ia = CdblX(testolinea.Split(",")(1)) * MmInPunti
+                width_ia = CdblX(testolinea.Split(",")(2)) * MmInPunti
+                Height_ia = CdblX(testolinea.Split(",")(3)) * MmInPunti
             End If
         End If
         FileClose(ff)
@@ -158,18 +158,18 @@ Partial Module Module1
             ' Etichetta_Width and Etichetta_Height act as the page margin, and the gap is the
             ' pitch between label origins. Column 3 with margin 5 and gap 70 gives (5 + 2*70) *
             ' 2.8346 = 411 pt.
-            sx = (Etichetta_Width + (IniziaColonnaStatica - 1) * Gap_Etichette_Width) * ModelloEtichetta
+            sx = (Etichetta_Width + (IniziaColonnaStatica - 1) * Gap_Etichette_Width) * MmInPunti
             Dim sy As Integer
-            sy = (Etichetta_Height + (IniziaRigaStatica - 1) * Gap_Etichette_Heigth) * ModelloEtichetta
+            sy = (Etichetta_Height + (IniziaRigaStatica - 1) * Gap_Etichette_Heigth) * MmInPunti
             Dim xx, yy As Integer
-            xx = (Etichetta_Width + (IniziaColonnaStatica - 1) * Gap_Etichette_Width) * ModelloEtichetta
-            yy = (Etichetta_Height + (IniziaRigaStatica - 1) * Gap_Etichette_Heigth) * ModelloEtichetta
+            xx = (Etichetta_Width + (IniziaColonnaStatica - 1) * Gap_Etichette_Width) * MmInPunti
+            yy = (Etichetta_Height + (IniziaRigaStatica - 1) * Gap_Etichette_Heigth) * MmInPunti
             Dim leftart, topart As Integer
             leftart = xx + ImgLeft
             topart = yy + ImgTop
 
-            ' intero is the EAN-13 image width in points and is not scaled from mm.
-            If intero <> 0 Then
+            ' LarghezzaEan13 is the EAN-13 image width in points and is not scaled from mm.
+            If LarghezzaEan13 <> 0 Then
                 If TipoEAN13 Then
                     If rs("codice").Value.ToString <> "" Then
                         ' When the last character does not match CheckBar, no barcode is drawn and
@@ -177,21 +177,21 @@ Partial Module Module1
                         If Right(rs("codice").Value, 1) = CheckBar(rs("codice").Value) Then
                             If rs("codice").Value.ToString.Length = 13 Then
                                 If Not IsNothing(Barcodeean13(rs("codice").Value)) Then
-                                    e.Graphics.DrawImage(Barcodeean13(rs("codice").Value), sx, sy, intero, 20)
+                                    e.Graphics.DrawImage(Barcodeean13(rs("codice").Value), sx, sy, LarghezzaEan13, 20)
                                 End If
                                 sy = sy + 20
                             Else
                                 If Not IsNothing(barcode.DrawBarCode(rs("codice").Value)) Then
                                     e.Graphics.DrawImage(barcode.DrawBarCode(rs("codice").Value), sx, sy)
                                     ' Text starts 1 mm above the bottom of the Code128 image.
-                                    sy += (barcode.DrawBarCode(rs("codice").Value).Height - (1 * ModelloEtichetta))
+                                    sy += (barcode.DrawBarCode(rs("codice").Value).Height - (1 * MmInPunti))
                                 End If
                             End If
                         End If
                     End If
                 Else
                     e.Graphics.DrawImage(barcode.DrawBarCode(rs("codice").Value), sx, sy)
-                    sy += (barcode.DrawBarCode(rs("codice").Value).Height - (1 * ModelloEtichetta))
+                    sy += (barcode.DrawBarCode(rs("codice").Value).Height - (1 * MmInPunti))
                 End If
             End If
 
@@ -204,14 +204,14 @@ Partial Module Module1
                     fs.Alignment = StringAlignment.Near
                     drawFont = New Font("Arial", pointsize(kk), FontStyle.Regular)
                     Dim height As Single
-                    ' Each text line is capped at font_prezzo times the height of one line and is
+                    ' Each text line is capped at RigheTesto times the height of one line and is
                     ' shrunk to the measured height when the text is shorter.
-                    height = (e.Graphics.MeasureString("A", drawFont, 1000)).Height * font_prezzo
+                    height = (e.Graphics.MeasureString("A", drawFont, 1000)).Height * RigheTesto
                     ' Text wraps at the label pitch minus 5 mm.
-                    Dim Height1 = (e.Graphics.MeasureString(a, drawFont, (Gap_Etichette_Width - 5) * ModelloEtichetta)).Height
+                    Dim Height1 = (e.Graphics.MeasureString(a, drawFont, (Gap_Etichette_Width - 5) * MmInPunti)).Height
                     If Height1 < height Then height = Height1
 
-                    e.Graphics.DrawString(a, drawFont, Brushes.Black, New Rectangle(sx, sy, (Gap_Etichette_Width - 5) * ModelloEtichetta, height))
+                    e.Graphics.DrawString(a, drawFont, Brushes.Black, New Rectangle(sx, sy, (Gap_Etichette_Width - 5) * MmInPunti, height))
 
                     sy += height
                 End If
@@ -222,11 +222,11 @@ Partial Module Module1
             a = rs("prezzo").Value
             fs = New StringFormat(StringFormatFlags.LineLimit)
             fs.Alignment = StringAlignment.Far
-            ' Wimg is the bold price font size in points. A value of 0 or 1 prints no price.
-            If Wimg > 1 Then
+            ' FontPrezzo is the bold price font size in points. A value of 0 or 1 prints no price.
+            If FontPrezzo > 1 Then
 
 
-                drawFont = New Font("Arial", Wimg, FontStyle.Bold)
+                drawFont = New Font("Arial", FontPrezzo, FontStyle.Bold)
                 Dim wmax = e.Graphics.MeasureString(a, drawFont, 1000).Width
                 Dim Height = e.Graphics.MeasureString(a, drawFont, 1000).Height
                 ' The price is right-aligned so that its right edge sits at the image offset, and
