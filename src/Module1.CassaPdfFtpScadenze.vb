@@ -442,16 +442,14 @@ Partial Module Module1
             data2 = CDate(Data)
         End If
         For r As Object = 1 To rs.Fields("Nrate").Value
-            Dim imp As Decimal
-            imp = importo
             griglia.Rows.Add()
             If r < rs.Fields("Nrate").Value Then
                 ' The last instalment takes the remainder so the instalments add up to importo
                 ' exactly. If the rounded share of 100.00 over 3 is 33.33, the last one is 100.00
                 ' - 2 × 33.33 = 33.34.
-                griglia.Rows.Item(r - 1).Cells("importo").Value = mylibreria.Arrot(imp / rs.Fields("Nrate").Value, 0.01D, 0)
+                griglia.Rows.Item(r - 1).Cells("importo").Value = mylibreria.Arrot(importo / rs.Fields("Nrate").Value, 0.01D, 0)
             Else
-                griglia.Rows.Item(r - 1).Cells("importo").Value = imp - (mylibreria.Arrot(imp / rs.Fields("Nrate").Value, 0.01D, 0) * (rs.Fields("Nrate").Value - 1))
+                griglia.Rows.Item(r - 1).Cells("importo").Value = importo - (mylibreria.Arrot(importo / rs.Fields("Nrate").Value, 0.01D, 0) * (rs.Fields("Nrate").Value - 1))
             End If
             Dim tipodataScadenzainiziale As DateInterval = DateInterval.Day
             Dim tipodataScadenzaListaSuccessive As DateInterval = DateInterval.Day

@@ -325,14 +325,14 @@ Public NDec As Decimal
       quantcumul = 0
       For i = lista.Count - 1 To 0 Step -1
 
-        Dim quantit_ As Single
-        quantit_ = lista(i).Quantita
+        Dim qit As Single
+        qit = lista(i).Quantita
 
-        If (quantcumul + quantit_ > Myquantità) Then
-          quantit_ = Myquantità - quantcumul
+        If (quantcumul + qit > Myquantità) Then
+          qit = Myquantità - quantcumul
         End If
-        quantcumul += quantit_
-        costomedio += quantit_ * CSng(lista(i).Costo)
+        quantcumul += qit
+        costomedio += qit * CSng(lista(i).Costo)
 
         If quantcumul >= Myquantità Then
           Exit For

@@ -7,7 +7,6 @@ Partial Module mylibreria
         Dim Mycampo As String = ""
         Dim SCampo As Control
         Dim ctrls As New ControlsCollection(myform)
-        Dim obj As Control
         Dim recordDestinazione As New ADODB.Recordset
         recordDestinazione.Open("Select * from " & Mytabella & " where " & NomeCampoChiave & "=" & Chiave & " order by " & NomeCampoChiave & " desc limit 1", MyConn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If recordDestinazione.BOF = False Then
@@ -17,17 +16,16 @@ Partial Module mylibreria
                     If Mycampo <> NomeCampoChiave.ToUpper And ctrls.Controls.Contains(Mycampo) Then
                         SCampo = ctrls.Controls(Mycampo)
 
-                        obj = SCampo
-                        If TypeOf obj Is RadioButton Or TypeOf obj Is CheckBox Then
-                            If TypeOf obj Is RadioButton Then
-                                Dim o As RadioButton = CType(obj, RadioButton)
+                        If TypeOf SCampo Is RadioButton Or TypeOf SCampo Is CheckBox Then
+                            If TypeOf SCampo Is RadioButton Then
+                                Dim o As RadioButton = CType(SCampo, RadioButton)
                                 o.Checked = CBool(fld.Value)
                             Else
-                                Dim o As CheckBox = CType(obj, CheckBox)
+                                Dim o As CheckBox = CType(SCampo, CheckBox)
                                 o.Checked = IIf(Not IsDBNull(fld.Value), fld.Value, 0)
                             End If
                         Else
-                            obj.Text = NullotoVuoto(fld.Value)
+                            SCampo.Text = NullotoVuoto(fld.Value)
                         End If
                     End If
                 Catch ex As Exception
@@ -77,7 +75,6 @@ Partial Module mylibreria
         Dim Mycampo As String = ""
         Dim SCampo As Control
         Dim ctrls As New ControlsCollection(myform)
-        Dim obj As Control
         Dim CampiAggiornare As String = ""
         Dim comando As New ADODB.Command
 
@@ -107,13 +104,12 @@ Partial Module mylibreria
                             CampiAggiornare &= "," & fld.Name & "=null"
                         End If
                     Else
-                        obj = SCampo
-                        If TypeOf obj Is RadioButton Or TypeOf obj Is CheckBox Then
-                            If TypeOf obj Is RadioButton Then
-                                Dim o As RadioButton = CType(obj, RadioButton)
+                        If TypeOf SCampo Is RadioButton Or TypeOf SCampo Is CheckBox Then
+                            If TypeOf SCampo Is RadioButton Then
+                                Dim o As RadioButton = CType(SCampo, RadioButton)
                                 CampiAggiornare &= "," & fld.Name & "=" & IIf(o.Checked, 1, 0)
                             Else
-                                Dim o As CheckBox = CType(obj, CheckBox)
+                                Dim o As CheckBox = CType(SCampo, CheckBox)
                                 CampiAggiornare &= "," & fld.Name & "=" & IIf(o.Checked, 1, 0)
                             End If
                         Else
