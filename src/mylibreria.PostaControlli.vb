@@ -108,7 +108,6 @@ Partial Module mylibreria
     ''' </summary>
     Public Sub InvioEmailFileMessaggio(ByVal Destinatari As String, ByVal Oggetto As String, ByVal Messaggio As String, ByVal MyForm As Form, Optional ByVal Filemessaggio As String = "", Optional ByVal Allegato As String() = Nothing, Optional ByVal Senddirect As Boolean = False)
         Dim MyMAPI As MAPI
-        Dim Campitrovati As New List(Of String)
         Dim Arraydestinatari As String()
         '<<D_ADESS1>>
         '<<lstsolleciti>>_00
@@ -117,7 +116,6 @@ Partial Module mylibreria
             ' are filled too.
             Messaggio &= File.ReadAllText(Filemessaggio, System.Text.Encoding.GetEncoding(1252))
         End If
-        Campitrovati = CampiCompresiTra(Messaggio, "<<", ">>")
 
         ' ControlsCollection walks nested containers, so controls inside panels or group boxes are
         ' found as well.
@@ -302,16 +300,11 @@ Partial Module mylibreria
     Public Function invioemailSmtpDiretta(ByVal Emailmittente As String, ByVal nomeutente As String, ByVal password As String, ByVal serveruscita As String, ByVal Destinatari As String, ByVal Oggetto As String, ByVal Messaggio As String, ByVal MyForm As Form, Optional ByVal Filemessaggio As String = "", Optional ByVal Allegato As String = "") As Boolean
         Dim Destinatario As System.Net.Mail.MailAddress
         Dim mittente As System.Net.Mail.MailAddress
-        Dim Campitrovati As New List(Of String)
-        Dim ind As Integer = 0
         Dim arraydestinatari As String()
-        Dim ritorno As Boolean = False
-        Dim SMTPok As Boolean = False
         If Filemessaggio <> "" Then
             'leggi il file in una stringa e elemina eventuali piè di pagina dopo EOF
             Messaggio &= File.ReadAllText(Filemessaggio, System.Text.Encoding.GetEncoding(1252))
         End If
-        Campitrovati = CampiCompresiTra(Messaggio, "<<", ">>")
 
         Dim NewCol As New ControlsCollection(MyForm)
         For Each ctl As Control In NewCol.Controls
@@ -441,8 +434,6 @@ Partial Module mylibreria
         End Property
 
         Private Class ControlWalker
-            Private mContainer As Object
-
             Public Sub New(ByVal Container As Object)
                 If Container.HasChildren Then
                     For Each Control As Control In Container.Controls
@@ -475,8 +466,6 @@ Partial Module mylibreria
         End Property
 
         Private Class ControlWalker
-            Private mContainer As Object
-
             Public Sub New(ByVal Container As Object)
                 If Container.Nodes.Count Then
                     For Each nod As TreeNode In Container.Nodes
@@ -536,8 +525,6 @@ Public Class ProgressCell
         Dim str As String = pct.ToString & " %"
         Dim carattere As New System.Drawing.Font("Verdana", 10, FontStyle.Regular)
 
-        Dim Width As Integer = CInt(g.MeasureString(str, carattere).Width)
-        Dim Height As Integer = CInt(g.MeasureString(str, carattere).Height)
         g.DrawRectangle(Pens.Black, 2, 2, GetSize(rowIndex).Width - 6, GetSize(rowIndex).Height - 6)
         ' The fill scales with the inner width. Example: a cell 106 px wide at 50 % fills
         ' (106-6)*50/100 = 50 px. Values are not clamped, so a value above 100 draws past the
